@@ -1,0 +1,6 @@
+''' <summary>
+''' Class1 declares no members and holds no state or behaviour.
+''' </summary>
+Public Class Class1
+
+End Class

@@ -1,0 +1,205 @@
+Imports System.Data.SqlClient
+Imports TTDataAccess.FRW.TTDataAccess
+Imports System.Data.OleDb
+Namespace DAL_SysAdmin
+    ''' <summary>
+    ''' Reads Sheet1 of an uploaded loan takeover workbook and bulk-copies each row, stamped with
+    ''' file, dates and creator, into a SQL Server table. MarshalByRefObject lets code in another
+    ''' application domain use an instance by reference.
+    ''' </summary>
+    Public Class DAL_TakeOver_Bulk
+        Inherits System.MarshalByRefObject
+        Private P_CnStr As String
+        Private P_strType As String
+        Private p_Result As Integer
+        Dim dataread As SqlDataReader
+        Private intResult As Integer
+        Dim StrRet(2) As String
+        Dim StrLclRet(2) As String
+        Dim intRet As Integer
+        Dim DSObj As DataSet
+        Private colParam As Collection
+        Private colparamName As Collection
+        Private cnSQL As New SqlConnection
+        Private Coln() As Collection
+        Private DS As New DataSet
+        Private _ScrXmlSchema As String
+        Private _ScrXmlCaption As String
+        Private strerrmsg As String = "<ERRMSG></ERRMSG>"
+        dim objBConfg as new WELNONOFRW.FRW.CBS_Config.CBS_Config
+        dim objXMLMsg as new WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+        dim objTheDll as new WELNONOFRW.FRW.TTDeveloper.StrManip
+
+        Dim objdb As New DataAccess
+        Dim objDATxn As New DAComCon
+        Dim objbr As New WELNONO.BRValidation.ClsBRValidation
+        Dim objBnkSysGen As New WELNONO.WELNONOGEN.clsWELNONOGEN
+        Dim ObjDb1 As New TTDataAccess.FRW.TTDataAccess.DAComCon
+        Dim strConn As String
+        Dim datast As DataSet
+        Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
+        ''' <summary>
+        ''' Loads the connection string and database type from configuration. Any failure is
+        ''' rethrown with its original stack trace.
+        ''' </summary>
+        Public Function FnInitComp()
+            Try
+
+                P_CnStr = objBConfg.GetCnStr
+                P_strType = objBConfg.GetDBType
+
+                objdb = New TTDataAccess.FRW.TTDataAccess.DataAccess
+                objdb.propDBType = P_strType
+
+            Catch ex As Exception
+                Throw
+            Finally
+            End Try
+        End Function
+
+
+        ''' <summary>
+        ''' Returns a three-element array in which only element 0 is set: "-1" for success,
+        ''' otherwise "0". An empty filepath returns "0" without reading the request or the file.
+        ''' Unlike the sweep loader, this method takes the value date as a parameter.
+        ''' </summary>
+        Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+            Try
+
+
+                Dim conStr As OleDbConnection = New OleDbConnection()
+
+                Dim cmd As OleDbCommand
+                If filepath <> "" Then
+                    Dim colName As New Collection
+                    Dim colvalue As New Collection
+                    Dim USRID, MNUID, DTID, BSDT, KEY As String
+
+                    Dim ds1 As New DataSet
+                    ' Parsing fills Coln, which FnRtnEntColValue reads below.
+                    objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg, "")
+                    strXml = objXMLMsg.FuncSetXMLString(Coln, DS, strerrmsg)
+                    With objBnkSysGen
+                        USRID = .FnRtnEntColValue(Coln, "evUsrId")
+                        MNUID = .FnRtnEntColValue(Coln, "evMnuId")
+                        DTID = .FnRtnEntColValue(Coln, "evDateTime")
+                        BSDT = .FnRtnEntColValue(Coln, "evBusnsDt")
+
+                    End With
+                    ' For example, "U1" & "M5" & "T9" gives "U1M5T9", which is the key passed with
+                    ' the connection string.
+                    KEY = USRID & MNUID & DTID
+                    strConn = objBConfg.GetCnStr
+                    objDATxn.FuncCreateConnection(KEY, strConn)
+                    ' A flag of "1" opens an .xls workbook through Jet; any other value uses ACE
+                    ' for .xlsx. HDR defaults to Yes, so both providers take column names from the
+                    ' first row.
+                    If flag = "1" Then
+                        conStr = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & filepath & ";Extended Properties=""Excel 8.0;IMEX=2""")
+                    Else
+                        conStr = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & filepath & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=2""")
+                    End If
+
+                    conStr.Open()
+
+                    ' Sheet headers contain spaces, so they must stay bracketed. Every request
+                    ' value is embedded as a literal with its quotes doubled, e.g. O'Neil becomes
+                    ' 'O''Neil'. CrtdBy takes the user id and CrtdDt takes the request's
+                    ' evDateTime text.
+                    Dim str As String = "SELECT [Branch Name],[Account ID],[Outstanding],[Borrower Name],[Borrower Mobile No],[Present ROI],[Bank name and ROI],[Our Card Rate],[Remarks],[Retained],'" & Replace(filename, "'", "''") & "' As Filename ,'" & Replace(CycleId, "'", "''") & "' as Cycleid,'" & Replace(BSDT, "'", "''") & "' as BusnDt, '" & Replace(valuedt, "'", "''") & "' as Valuedt,'N' as Approve,'" & Replace(USRID, "'", "''") & "' as CrtdBy,'" & Replace(DTID, "'", "''") & "' as CrtdDt   FROM [Sheet1$]  where [Branch Name]<>Null OR[Account ID]<>Null OR[Outstanding]<>Null OR[Borrower Name]<>Null OR[Borrower Mobile No]<>Null OR[Present ROI]<>Null OR[Bank name and ROI]<>Null OR[Our Card Rate]<>Null OR[Remarks]<>Null OR[Retained]<>Null"
+                    cmd = New OleDbCommand(str, conStr)
+                    Using dr As System.Data.Common.DbDataReader = cmd.ExecuteReader()
+
+
+                        Dim conString As String = ObjDb1.FuncGetConnString()
+
+                        ' SqlBulkCopy opens its own connection from this string, separate from the
+                        ' one created above under KEY.
+                        Using bulkCopy As SqlBulkCopy = New SqlBulkCopy(conString)
+
+                            ' Source names must match the sheet headers and SELECT aliases
+                            ' character for character, including spaces.
+                            bulkCopy.ColumnMappings.Add("Branch Name", "BrName")
+                            bulkCopy.ColumnMappings.Add("Account ID", "AcctID")
+                            bulkCopy.ColumnMappings.Add("Outstanding", "OSAmt")
+                            bulkCopy.ColumnMappings.Add("Borrower Name", "BorrowerName")
+                            bulkCopy.ColumnMappings.Add("Borrower Mobile No", "BorrowerMobNo")
+                            bulkCopy.ColumnMappings.Add("Present ROI", "PresentROI")
+                            bulkCopy.ColumnMappings.Add("Bank name and ROI", "BankNameROI")
+                            bulkCopy.ColumnMappings.Add("Our Card Rate", "OurCardRate")
+                            bulkCopy.ColumnMappings.Add("Remarks", "Remarks")
+                            bulkCopy.ColumnMappings.Add("Retained", "Retained")
+                            bulkCopy.ColumnMappings.Add("Filename", "FName")
+                            bulkCopy.ColumnMappings.Add("BusnDt", "BusnDt")
+                            bulkCopy.ColumnMappings.Add("Approve", "Approve")
+                            ' The same Approve source feeds a second destination, so Rejected also
+                            ' starts as 'N'.
+                            bulkCopy.ColumnMappings.Add("Approve", "Rejected")
+                            bulkCopy.ColumnMappings.Add("CrtdBy", "CrtdBy")
+                            bulkCopy.ColumnMappings.Add("CrtdDt", "CrtdDt")
+
+                            bulkCopy.DestinationTableName = "lon_tTakeOverBulk"
+                            ' A bulk copy failure is shown and swallowed here, so it never reaches
+                            ' the outer Catch.
+                            Try
+
+                                bulkCopy.WriteToServer(dr)
+                                dr.Close()
+                                p_Result = -1
+                            Catch ex As Exception
+                                MsgBox(ex.ToString)
+                            End Try
+                        End Using
+                    End Using
+                    conStr.Close()
+
+                    ' In this class p_Result is only ever set to -1, after WriteToServer returns.
+                    If p_Result >= 1 Or p_Result = -1 Then
+
+                        StrLclRet(0) = "-1"
+
+                    Else
+                        StrLclRet(0) = "0"
+                        intResult = 0
+
+
+                    End If
+
+
+                    Return StrLclRet
+                Else
+                    StrLclRet(0) = "0"
+                    Return StrLclRet
+                End If
+            Catch
+                Throw
+            Finally
+            End Try
+
+        End Function
+        Public Property ScrXmlSchema() As String
+            Set(ByVal Value As String)
+
+                _ScrXmlSchema = Value
+
+            End Set
+            Get
+
+                Return _ScrXmlSchema
+
+            End Get
+        End Property
+        Public Property ScrXmlCaption() As String
+            Set(ByVal Value As String)
+
+                _ScrXmlCaption = Value
+
+            End Set
+            Get
+
+                Return _ScrXmlCaption
+
+            End Get
+        End Property
+    End Class
+End Namespace
