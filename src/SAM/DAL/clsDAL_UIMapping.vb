@@ -81,7 +81,7 @@ Public Class clsDAL_UIMapping
     Dim colnEntVar() As Collection
     Dim objTxn As New DAComCon
     Dim strlang As String
-    Dim objseq As New DAComCon_SeqCreator
+    Dim objseq As New clsDAL_SeqCreator
     Dim objBr As New ClsBRValidation
 
     Private mode As String
