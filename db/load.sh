@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Starts the local PostgreSQL 15 cluster (installing it where it is missing) and loads the database
-# 'welnono' (or \$WELNONO_DB) anew from db/*.sql and the framework stand-ins' stubs/frw_schema.sql. Run as root.
+# 'welnono' (or $WELNONO_DB) anew from db/*.sql and the framework stand-ins' stubs/frw_schema.sql. Run as root.
 set -euo pipefail
 cd "$(dirname "$0")/.."
 db=${WELNONO_DB:-welnono}
