@@ -42,12 +42,13 @@ Namespace System.Data.SqlClient
         Public Property DestinationTableName As String
 
         ' Inserts each row's mapped columns into the destination table, all rows in one
-        ' transaction. A mapping whose source the reader lacks fails before anything is written.
+        ' transaction. A mapping whose source the reader lacks fails before anything is written; a
+        ' source name in brackets is looked up without them, as SqlBulkCopy's is.
         Public Sub WriteToServer(ByVal reader As DbDataReader)
             Dim lstOrdinals As New List(Of Integer)
             For Each map As SqlBulkCopyColumnMapping In ColumnMappings
                 Try
-                    lstOrdinals.Add(reader.GetOrdinal(map.SourceColumn))
+                    lstOrdinals.Add(reader.GetOrdinal(If(map.SourceColumn.StartsWith("["), map.SourceColumn.Substring(1, map.SourceColumn.Length - 2), map.SourceColumn)))
                 Catch ex As IndexOutOfRangeException
                     Throw New InvalidOperationException("The given ColumnMapping does not match up with any column in the source or destination: " & map.SourceColumn, ex)
                 End Try
