@@ -6,7 +6,9 @@ Imports NPOI.XSSF.UserModel
 ' Writes the small workbooks that the upload tests hand to FnInsertData.
 Public Module UploadBook
 
-    ' Sheet1 of a new .xls (Excel 8.0) or .xlsx workbook in the temp folder: the headers ("|"
+    Private ReadOnly Folder As String = Directory.CreateTempSubdirectory("welnono-uploads").FullName
+
+    ' Sheet1 of a new .xls (Excel 8.0) or .xlsx workbook in this run's temp folder: the headers ("|"
     ' between them), a row whose cells read header & "1", an empty row, and a row of header & "2".
     Public Function Book(ByVal strHeaders As String, Optional ByVal blnXls As Boolean = False) As String
         Dim wb As IWorkbook = If(blnXls, CType(New HSSFWorkbook(), IWorkbook), New XSSFWorkbook())
@@ -18,7 +20,7 @@ Public Module UploadBook
                 If r <> 2 Then row.CreateCell(c).SetCellValue(If(r = 0, headers(c), headers(c) & If(r = 1, "1", "2")))
             Next
         Next
-        Dim strPath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & If(blnXls, ".xls", ".xlsx"))
+        Dim strPath As String = Path.Combine(Folder, Guid.NewGuid().ToString("N") & If(blnXls, ".xls", ".xlsx"))
         Using fs As New FileStream(strPath, FileMode.Create)
             wb.Write(fs)
         End Using
