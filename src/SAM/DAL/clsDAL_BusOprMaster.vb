@@ -72,6 +72,7 @@ Namespace SAM.DAL
                 Dim colparamname As New Collection
                 colparamname.Add("@P_OprtnId")
                 colParam.Add(KeyFieldValue1)
+                ds = objCon.FuncSPRtnDS(UniqueID, "SAM_dBusOprMaster", colParam)
 
                 ' Only slot 0 is filled here, so slots 1 and 2 come back as Nothing.
                 strRet(0) = "-1"
