@@ -267,7 +267,7 @@ Public Class ClsDAL_MenuMaster
             intDRowCount = 0
             If DS.Tables(0).Rows.Count > 0 Then
                 For intColCount = 0 To DS.Tables(0).Columns.Count - 1
-                    If Not DS.Tables(0).Rows(0).Item(intColCount) Then
+                    If Not CBool(DS.Tables(0).Rows(0).Item(intColCount)) Then
                         drRow = dsTemp.Tables(0).NewRow
                         dsTemp.Tables(0).Rows.Add(drRow)
                         dsTemp.Tables(0).Rows(intDRowCount).Item(0) = DS.Tables(0).Rows(0).Item(intColCount)
@@ -303,7 +303,7 @@ Public Class ClsDAL_MenuMaster
             End With
             intDRowCount = 0
             For intColCount = 0 To DS.Tables(0).Columns.Count - 1
-                If Not DS.Tables(0).Rows(0).Item(intColCount) Then
+                If Not CBool(DS.Tables(0).Rows(0).Item(intColCount)) Then
                     drRow = dsTemp.Tables(0).NewRow
                     dsTemp.Tables(0).Rows.Add(drRow)
                     dsTemp.Tables(0).Rows(intDRowCount).Item(0) = DS.Tables(0).Rows(0).Item(intColCount)
