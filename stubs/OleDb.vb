@@ -35,7 +35,6 @@ Namespace System.Data.OleDb
     End Class
 
     Public Class OleDbConnection
-        Implements IDisposable
 
         Private ReadOnly csb As New OleDbConnectionStringBuilder
         Friend Workbook As IWorkbook
@@ -65,10 +64,6 @@ Namespace System.Data.OleDb
             If Workbook IsNot Nothing Then Workbook.Close()
             Workbook = Nothing
         End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Close()
-        End Sub
     End Class
 
     Public Class OleDbParameter
@@ -87,7 +82,6 @@ Namespace System.Data.OleDb
     End Class
 
     Public Class OleDbCommand
-        Implements IDisposable
 
         Private Shared ReadOnly QueryForm As New Regex("^\s*SELECT\s+(?<list>.+?)\s+FROM\s+\[(?<sheet>[^\]]+)\$\]\s*(WHERE\s+(?<where>.*?))?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         Private Shared ReadOnly ItemForm As New Regex("^(?<expr>'(?:[^']|'')*'|\?|\*|\[[^\]]+\]|[^\s'\[\]]+)(?:\s*\bAs\s+(?<alias>\[[^\]]+\]|\S+))?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
@@ -212,9 +206,6 @@ Namespace System.Data.OleDb
             Next
             Return New OleDbDataReader(result.CreateDataReader())
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     ' The rows of a query, read forward once.
