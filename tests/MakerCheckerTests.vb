@@ -32,6 +32,28 @@ Public Class MakerCheckerTests
         Return Query("SELECT 1 FROM frw_tunauth WHERE menuid = $1 AND mainval = $2", strMenu, strMainVal).Rows.Count
     End Function
 
+    ' The named columns ("|" between them) of the rows with the id, "|" between values, ";" between rows.
+    Private Shared Function Rows(ByVal strTable As String, ByVal strIdCol As String, ByVal strId As String, ByVal strCols As String) As String
+        Dim dt As DataTable = Query("SELECT " & strCols.Replace("|", ", ") & " FROM " & strTable & " WHERE " & strIdCol & " = $1", strId)
+        Return String.Join(";", dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+    End Function
+
+    ' After the first approval, on a menu that keeps history: a second maker's change of one value
+    ' (strOld to strNew) copies the approved row to the history table, and a checker's approval
+    ' writes the new value with Approve "Y"; a further change that is rejected leaves those standing.
+    Private Shared Sub ChangeApproveChangeReject(ByVal obj As Object, ByVal strUpdate As String, ByVal strMenu As String, ByVal strId As String, ByVal strXml As String, _
+            ByVal strTable As String, ByVal strIdCol As String, ByVal strCols As String, ByVal strOld As String, ByVal strNew As String)
+        Query("INSERT INTO sam_tmenumst (menuid, scrid, ishistreqd) VALUES ($1, 'S1', '1')", strMenu)
+        Dim strApproved As String = Rows(strTable, strIdCol, strId, strCols)
+        CallByName(obj, strUpdate, CallType.Method, Key, strMenu, strId, Br, "MAKER2", "2026-12-03", strXml.Replace(strOld, strNew), Br, "M", "S1")
+        Assert.Equal(strApproved, Rows(strTable & "hist", strIdCol, strId, strCols))
+        Assert.Equal("P003", CStr(obj.FnApprove(Key, strMenu, strId, Br, "CHECKER", "2026-12-04", "M")(1)))
+        Assert.Equal(strApproved.Replace(strOld, strNew), Rows(strTable, strIdCol, strId, strCols))
+        CallByName(obj, strUpdate, CallType.Method, Key, strMenu, strId, Br, "MAKER", "2026-12-05", strXml.Replace(strOld, "X"), Br, "M", "S1")
+        Assert.Equal("P004", CStr(obj.FnReject(Key, strMenu, strId, Br, "M", strXml, "CHECKER", "2026-12-06")(1)))
+        Assert.Equal(strApproved.Replace(strOld, strNew), Rows(strTable, strIdCol, strId, strCols))
+    End Sub
+
     <Fact>
     Public Sub AutoPost_UpdateViewApproveView()
         Dim strId As String = NewId("AP"), strMenu As String = NewId("M")
@@ -52,12 +74,13 @@ Public Class MakerCheckerTests
         Assert.Equal("ITEMDET", item.Name.LocalName)
         Assert.Equal("GL20", item.Attribute("crglcode").Value)
         Assert.Null(item.Attribute("approve"))
+
+        ChangeApproveChangeReject(obj, "FnUpdate", strMenu, strId, ds.GetXml(), "acc_tautopostdtls", "autopostid", "oprtnid|drglcode|crglcode|approve", "GL20", "GL30")
     End Sub
 
-    ' A new record that the checker rejects is gone; an approved one that is changed and then
-    ' rejected stands again as approved, and where its menu keeps history the change kept a copy.
+    ' A new record that the checker rejects is gone.
     <Fact>
-    Public Sub AutoPost_RejectRemovesNewRecordAndRestoresApprovedOne()
+    Public Sub AutoPost_RejectRemovesNewRecord()
         Dim strId As String = NewId("AP"), strMenu As String = NewId("M")
         Dim obj As New DAL_AutoPostDetails
         Dim strXml As String = Screen("TBLAUTOPOST", "AutoPostId", strId, "OprtnId", "OP1", "DrGLCode", "GL10", "CrGLCode", "GL20").GetXml()
@@ -66,15 +89,6 @@ Public Class MakerCheckerTests
         Assert.Equal(New String() {"-1", "P004"}, obj.FnReject(Key, strMenu, strId, Br, "N", strXml, "CHECKER", "2026-12-02").Take(2).ToArray())
         Assert.Equal(0, Query("SELECT 1 FROM acc_tautopostdtls WHERE autopostid = $1", strId).Rows.Count)
         Assert.Equal(0, Pending(strMenu, strId))
-
-        Query("INSERT INTO sam_tmenumst (menuid, scrid, ishistreqd) VALUES ($1, 'S1', '1')", strMenu)
-        obj.FnUpdate(Key, strMenu, strId, Br, "MAKER", "2026-12-01", strXml, Br, "N", "S1")
-        obj.FnApprove(Key, strMenu, strId, Br, "CHECKER", "2026-12-02", "N")
-        obj.FnUpdate(Key, strMenu, strId, Br, "MAKER", "2026-12-03", strXml.Replace("GL20", "GL30"), Br, "M", "S1")
-        Assert.Equal("Y", CStr(Query("SELECT approve FROM acc_tautopostdtlshist WHERE autopostid = $1", strId).Rows(0)(0)))
-        Assert.Equal("P004", CStr(obj.FnReject(Key, strMenu, strId, Br, "M", strXml, "CHECKER", "2026-12-04")(1)))
-        Dim row As DataRow = Query("SELECT approve, crglcode FROM acc_tautopostdtls WHERE autopostid = $1", strId).Rows(0)
-        Assert.Equal(New Object() {"Y", "GL20"}, New Object() {row("approve"), row("crglcode")})
     End Sub
 
     ' The maker can't approve their own change (P007); with nothing pending there is nothing to
@@ -104,6 +118,8 @@ Public Class MakerCheckerTests
         Assert.Equal(0, Pending(strMenu, strId))
         Assert.Equal("-1", CStr(obj.FnGetView(Key, strId, ds)(0)))
         Assert.Equal("Rent", XElement.Parse(ds.Tables("TBLCONTROL").Rows(0)("GrdBOAutoPost_GrdXml")).Attribute("narration").Value)
+        Assert.Equal(strId & "|GL55|D|Rent|Y|MAKER|2026-12-01|CHECKER|2026-12-02", Rows("acc_tglautopostdtls", "glautopostid", strId, "glautopostid|glcode|drcr|narration|approve|crtdby|crtddt|authby|authdt"))
+        ChangeApproveChangeReject(obj, "FnUpdate", strMenu, strId, ds.GetXml(), "acc_tglautopostdtls", "glautopostid", "glcode|drcr|narration|approve|authby", "Rent", "Lease")
 
         Dim strNew As String = NewId("GL")
         Dim strXml As String = ds.GetXml().Replace(strId, strNew)
@@ -118,6 +134,7 @@ Public Class MakerCheckerTests
         Dim strId As String = NewId("PT"), strMenu As String = NewId("M")
         Dim obj As New clsDAL_PayoutTypeEnt
         Dim ds As DataSet = Screen("TBLPAYOUTTYPE", "PayoutTypeId", strId, "PayoutTypeDesc", "Monthly interest", "PayoutMode", "CASH")
+        Dim strXml As String = ds.GetXml()
 
         Assert.Equal("-1", CStr(obj.FnUpdateRec(Key, strMenu, strId, Br, "MAKER", "2026-12-01", ds.GetXml(), Br, "N", "S1")(0)))
         Assert.Equal(New String() {"0", "V017"}, obj.FnGetView(Key, strId, ds).Take(2).ToArray())
@@ -126,9 +143,10 @@ Public Class MakerCheckerTests
         Assert.Equal("-1", CStr(obj.FnGetView(Key, strId, ds)(0)))
         Assert.Equal("Monthly interest", CStr(ds.Tables(0).Rows(0)("payouttypedesc")))
         Assert.Equal("T1", CStr(ds.Tables("TBLOMTASK").Rows(0)("Task")))
+        ChangeApproveChangeReject(obj, "FnUpdateRec", strMenu, strId, strXml, "lon_tpayouttype", "payouttypeid", "payouttypedesc|payoutmode|approve|authby", "Monthly interest", "Half-yearly")
 
         Dim strNew As String = NewId("PT")
-        Dim strXml As String = Screen("TBLPAYOUTTYPE", "PayoutTypeId", strNew, "PayoutTypeDesc", "Quarterly", "PayoutMode", "CASH").GetXml()
+        strXml = Screen("TBLPAYOUTTYPE", "PayoutTypeId", strNew, "PayoutTypeDesc", "Quarterly", "PayoutMode", "CASH").GetXml()
         obj.FnUpdateRec(Key, strMenu, strNew, Br, "MAKER", "2026-12-01", strXml, Br, "N", "S1")
         Assert.Equal(New String() {"-1", "P004"}, obj.FnReject(Key, strMenu, strNew, Br, "N", strXml, "CHECKER", "2026-12-02").Take(2).ToArray())
         Assert.Equal(0, Query("SELECT 1 FROM lon_tpayouttype WHERE payouttypeid = $1", strNew).Rows.Count)
