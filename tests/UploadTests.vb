@@ -1,7 +1,8 @@
 Imports WELNONO.DAL_SysAdmin
 
 ' J18-J39: each upload reads Sheet1 of its own workbook (two data rows around an empty one) and
-' bulk-copies the non-empty rows, with the constants that its query adds, into its staging table.
+' bulk-copies the rows that its WHERE keeps, with the constants that its query adds, into its
+' staging table.
 Public Class UploadTests
 
     Private Const Req As String = "<DataSet><Table><evUsrId>UPU1</evUsrId><evMnuId>M9</evMnuId><evDateTime>2024-05-01 10:00</evDateTime><EVBUSNSDT>2024-05-02</EVBUSNSDT></Table></DataSet>"
@@ -22,11 +23,17 @@ Public Class UploadTests
         Assert.Equal({strExpected.Replace("#", "1"), strExpected.Replace("#", "2")}, rows.ToArray())
     End Sub
 
+    ' The headers ("|" between them) as the expected cells of Check: each header followed by "#".
+    Private Shared Function Cells(ByVal strHeaders As String) As String
+        Return String.Join("|", strHeaders.Split("|"c).Select(Function(h) h & "#"))
+    End Function
+
     <Fact>
     Public Sub J18_BRSUpload_Xls()
         Dim f As String = Tag("J18")
-        Dim ret() As String = New DAL_BRSUpload().FnInsertData(Req, Book("DAT_POST|DAT_VALUE|COD_CC_BRN_TXN|REF_CHQ_NO|COD_ACCT_NO|DAT_TXN|DEBIT|CREDIT|TXT_TXN_DESC|ClosingBalance|EFFECTS_CLEARED|DAT_CLR_EFFECT", True), "1", "C18", Dt, f)
-        Check(ret, "lon_tbrsdata", "filename", f, "cod_acct_no|dat_clr_effect|cycleid|valuedt|brsrundt|duedt|micr|tpslid|status", "COD_ACCT_NO#|DAT_CLR_EFFECT#|C18|" & Dt & "|" & Dt & "|" & Dt & "|1|1|1")
+        Const Headers As String = "DAT_POST|DAT_VALUE|COD_CC_BRN_TXN|REF_CHQ_NO|COD_ACCT_NO|DAT_TXN|DEBIT|CREDIT|TXT_TXN_DESC|ClosingBalance|EFFECTS_CLEARED|DAT_CLR_EFFECT"
+        Dim ret() As String = New DAL_BRSUpload().FnInsertData(Req, Book(Headers, True), "1", "C18", Dt, f)
+        Check(ret, "lon_tbrsdata", "filename", f, Headers.ToLower() & "|cycleid|valuedt|brsrundt|duedt|micr|tpslid|status", Cells(Headers) & "|C18|" & Dt & "|" & Dt & "|" & Dt & "|1|1|1")
     End Sub
 
     <Fact>
@@ -45,25 +52,28 @@ Public Class UploadTests
         Check(ret, "lon_tecsdata", "filename", f, "status|cycleid|valuedt|ecsrundt|duedt|micr|tpslid", "Status#|C19 |" & Dt & "|" & Dt & "|" & Dt & "|1|1")
     End Sub
 
+    ' The row filled only in columns outside the WHERE is not copied.
     <Fact>
     Public Sub J20_CloseAcctUp()
         Dim f As String = Tag("J20")
-        Dim ret() As String = New DAL_CloseAcctUp().FnInsertData(Req, Book("Brid|Prdid|Acctid|ClosureAllowed|AllowedTill"), "0", "C20", Dt, f)
-        Check(ret, "lon_tallowacctdata", "filename", f, "brid|allowedtill|cycleid|allowrundt|valuedt|duedt", "Brid#|AllowedTill#|C20|" & Dt & "|" & Dt & "|" & Dt)
+        Const Headers As String = "Brid|Prdid|Acctid|ClosureAllowed|AllowedTill"
+        Dim ret() As String = New DAL_CloseAcctUp().FnInsertData(Req, Book(Headers, False, "ClosureAllowed|AllowedTill"), "0", "C20", Dt, f)
+        Check(ret, "lon_tallowacctdata", "filename", f, Headers.ToLower() & "|cycleid|allowrundt|valuedt|duedt", Cells(Headers) & "|C20|" & Dt & "|" & Dt & "|" & Dt)
     End Sub
 
     <Fact>
     Public Sub J21_CoroacctUp_Xls()
         Dim f As String = Tag("J21")
         Dim ret() As String = New DAL_CoroacctUp().FnInsertData(Req, Book("Brid|Acctid|Emi_Deduction_yes|Proof_Available(Yes Proof Available/Proof will be obtained)", True), "1", "C21", Dt, f)
-        Check(ret, "lon_tcoroacctdata", "filename", f, "brid|emi_deduction_yesorno|proofavailable|crtddt|crtdby|cycleid|allowrundt|valuedt|duedt", "Brid#|Emi_Deduction_yes#|Proof_Available(Yes Proof Available/Proof will be obtained)#|" & Dt & "|UPU1|C21|" & Dt & "|" & Dt & "|" & Dt)
+        Check(ret, "lon_tcoroacctdata", "filename", f, "brid|acctid|emi_deduction_yesorno|proofavailable|crtddt|crtdby|cycleid|allowrundt|valuedt|duedt", "Brid#|Acctid#|Emi_Deduction_yes#|Proof_Available(Yes Proof Available/Proof will be obtained)#|" & Dt & "|UPU1|C21|" & Dt & "|" & Dt & "|" & Dt)
     End Sub
 
     <Fact>
     Public Sub J22_DiffintereUp()
         Dim f As String = Tag("J22")
-        Dim ret() As String = New DAL_DiffintereUp().FnInsertData(Req, Book("Brid|Prdid|Acctid|Amount|Txntype"), "0", "C22", Dt, f)
-        Check(ret, "lon_tdiffinterestdata", "filename", f, "brid|amount|txntype|cycleid|allowrundt|valuedt|duedt", "Brid#|Amount#|Txntype#|C22|" & Dt & "|" & Dt & "|" & Dt)
+        Const Headers As String = "Brid|Prdid|Acctid|Amount|Txntype"
+        Dim ret() As String = New DAL_DiffintereUp().FnInsertData(Req, Book(Headers), "0", "C22", Dt, f)
+        Check(ret, "lon_tdiffinterestdata", "filename", f, Headers.ToLower() & "|cycleid|allowrundt|valuedt|duedt", Cells(Headers) & "|C22|" & Dt & "|" & Dt & "|" & Dt)
     End Sub
 
     <Fact>
@@ -101,14 +111,14 @@ Public Class UploadTests
     Public Sub J26_FutureMarkingUpld()
         Dim f As String = Tag("J26")
         Dim ret() As String = New DAL_FutureMarkingUpld().FnInsertData(Req, Book(PaymentHeaders), "0", "C26", Dt, f)
-        Check(ret, "dep_tpaymentfileupload", "paymentfilename", f, "fdrno|payeename|reasonfordelay|cyclid|prcsdt", "FDRNO#|PayeeName#|ReasonforDelay#|C26|" & Dt)
+        Check(ret, "dep_tpaymentfileupload", "paymentfilename", f, PaymentHeaders.ToLower() & "|cyclid|prcsdt", Cells(PaymentHeaders) & "|C26|" & Dt)
     End Sub
 
     <Fact>
     Public Sub J26_FutureMarkingUpld_New_Xls()
         Dim f As String = Tag("J26n")
         Dim ret() As String = New DAL_FutureMarkingUpld().FnInsertData_new(Req, Book(PaymentHeaders, True), "1", "C26n", Dt, f, "BK1", "RB1")
-        Check(ret, "dep_tpaymentfileupload", "paymentfilename", f, "fdrno|micr|ifsc|cyclid|prcsdt", "FDRNO#|MICR#|IFSC#|C26n|" & Dt)
+        Check(ret, "dep_tpaymentfileupload", "paymentfilename", f, PaymentHeaders.ToLower() & "|cyclid|prcsdt", Cells(PaymentHeaders) & "|C26n|" & Dt)
     End Sub
 
     <Fact>
