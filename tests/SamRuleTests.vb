@@ -97,17 +97,23 @@ Public Class SamRuleTests
     End Sub
 
     Public Shared Function InitClasses() As IEnumerable(Of Object())
-        Return Asm.GetTypes().Where(Function(t) t.GetMethod("FnInitComp") IsNot Nothing OrElse t.GetMethod("FuncInitComp") IsNot Nothing).Select(Function(t) New Object() {t.FullName})
+        Return Asm.GetTypes().Where(Function(t) t.GetMethod("FnInitComp") IsNot Nothing OrElse t.GetMethod("FuncInitComp") IsNot Nothing) _
+            .SelectMany(Function(t) {New Object() {t.FullName, "1"}, New Object() {t.FullName, "2"}})
     End Function
 
-    ' J14: FnInitComp / FuncInitComp hands the configured DB type to the DataAccess that it sets
-    ' (clsDAL_ScreenMaster, which sets none, keeps it in P_strType).
+    ' J14: FnInitComp / FuncInitComp hands the DB type set in WELNONO_DBTYPE (SQL 1, OLE 2) to the
+    ' DataAccess that it sets (clsDAL_ScreenMaster, which sets none, keeps it in P_strType).
     <Theory, MemberData(NameOf(InitClasses))>
-    Public Sub InitComp_SetsTheConfiguredDbType(ByVal strClass As String)
+    Public Sub InitComp_SetsTheConfiguredDbType(ByVal strClass As String, ByVal strType As String)
         Dim t As Type = Asm.GetType(strClass)
         Dim obj As Object = Activator.CreateInstance(t)
-        Call If(t.GetMethod("FnInitComp"), t.GetMethod("FuncInitComp")).Invoke(obj, Nothing)
-        Dim strType As String = New WELNONOFRW.FRW.CBS_Config.CBS_Config().GetDBType()
+        Dim strOld As String = Environment.GetEnvironmentVariable("WELNONO_DBTYPE")
+        Environment.SetEnvironmentVariable("WELNONO_DBTYPE", strType)
+        Try
+            Call If(t.GetMethod("FnInitComp"), t.GetMethod("FuncInitComp")).Invoke(obj, Nothing)
+        Finally
+            Environment.SetEnvironmentVariable("WELNONO_DBTYPE", strOld)
+        End Try
         Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
         Dim fld As FieldInfo = t.GetFields(flags).SingleOrDefault(Function(f) f.FieldType Is GetType(DataAccess))
         If fld Is Nothing Then
