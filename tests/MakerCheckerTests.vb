@@ -136,7 +136,7 @@ Public Class MakerCheckerTests
         Dim ds As DataSet = Screen("TBLPAYOUTTYPE", "PayoutTypeId", strId, "PayoutTypeDesc", "Monthly interest", "PayoutMode", "CASH")
         Dim strXml As String = ds.GetXml()
 
-        Assert.Equal("-1", CStr(obj.FnUpdateRec(Key, strMenu, strId, Br, "MAKER", "2026-12-01", ds.GetXml(), Br, "N", "S1")(0)))
+        Assert.Equal("-1", CStr(obj.FnUpdateRec(Key, strMenu, strId, Br, "MAKER", "2026-12-01", strXml, Br, "N", "S1")(0)))
         Assert.Equal(New String() {"0", "V017"}, obj.FnGetView(Key, strId, ds).Take(2).ToArray())
         Assert.Equal(New String() {"-1", "P003"}, obj.FnApprove(Key, strMenu, strId, Br, "CHECKER", "2026-12-02", "N").Take(2).ToArray())
         Assert.Equal(0, Pending(strMenu, strId))
