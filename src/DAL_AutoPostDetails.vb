@@ -58,6 +58,7 @@ Partial Public Class DAL_AutoPostDetails
                 StrLclRet = objuna.FnInsertUnAuth(StrUniqId, strMenuId, strMainVal, StrBrId, "", strCrdBy, strCrdDt, strXml)
             End If
 
+            intResult = 0
             ' The main table is touched only when the pending save reported "-1".
             If StrLclRet(0) = "-1" Then
                 intResult = FnUpdateMainTab(StrUniqId, strXml, strMode, strCrdBy, strCrdDt, intIsHisFlag)

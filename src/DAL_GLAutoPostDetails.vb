@@ -47,6 +47,7 @@ Partial Public Class DAL_GLAutoPostDetails
             Else
                 StrLclRet = objuna.FnInsertUnAuth(StrUniqId, strMenuId, strMainVal, StrBrId, "", strCrdBy, strCrdDt, strXml)
             End If
+            intResult = 0
             ' The main table is touched only after the unauthorised store accepted the change.
             If StrLclRet(0) = "-1" Then
                 intResult = FnUpdateMainTab(StrUniqId, strXml, strMode, strCrdBy, strCrdDt, intHstCnt)

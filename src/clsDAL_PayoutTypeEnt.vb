@@ -74,6 +74,7 @@ Partial Public Class clsDAL_PayoutTypeEnt
                 StrLclRet = objuna.FnInsertUnAuth(StrUniqId, strMenuId, strMainVal, StrBrId, "", strCrdBy, strCrdDt, strXml)
             End If
 
+            intResult = 0
             'If the function returns -1 then insertion or updation successful in the UnAuth table
             If StrLclRet(0) = "-1" Then
 
