@@ -95,6 +95,6 @@ CREATE TABLE ref_trefinblkupd (
 -- DAL_TakeOver_Bulk
 CREATE TABLE lon_ttakeoverbulk (
     brname text, acctid text, osamt text, borrowername text, borrowermobno text, presentroi text,
-    banknameroi text, ourcardrate text, remarks text, retained text, fname text, busndt text,
-    approve text, rejected text, crtdby text, crtddt text
+    banknameroi text, ourcardrate text, remarks text, retained text, fname text, cycleid text,
+    busndt text, valuedt text, approve text, rejected text, crtdby text, crtddt text
 );

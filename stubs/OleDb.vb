@@ -1,7 +1,8 @@
 ' Stand-in for the Jet 4.0 / ACE 12.0 Excel provider behind System.Data.OleDb, which is Windows-only.
 ' It loads the workbook with NPOI (.xls for Excel 8.0, .xlsx for Excel 12.0) and evaluates the query
 ' forms that the upload classes give: a select list of *, [Name] or Name, 'literal' As Alias and
-' ? As Alias; FROM [SheetName$]; WHERE terms [Col]<>Null joined by OR.
+' ? As Alias; FROM [SheetName$]; WHERE terms joined by OR, read as Jet/ACE reads them: [Col] Is Not Null
+' is true where the cell is not empty, and a comparison with Null ([Col]<>Null) is never true.
 Imports System.Collections
 Imports System.Data.Common
 Imports System.IO
@@ -85,7 +86,7 @@ Namespace System.Data.OleDb
 
         Private Shared ReadOnly QueryForm As New Regex("^\s*SELECT\s+(?<list>.+?)\s+FROM\s+\[(?<sheet>[^\]]+)\$\]\s*(WHERE\s+(?<where>.*?))?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         Private Shared ReadOnly ItemForm As New Regex("^(?<expr>'(?:[^']|'')*'|\?|\*|\[[^\]]+\]|[^\s'\[\]]+)(?:\s*\bAs\s+(?<alias>\[[^\]]+\]|\S+))?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-        Private Shared ReadOnly TermForm As New Regex("(?:\[(?<col>[^\]]+)\]|(?<col>\w+))\s*<>\s*Null", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly TermForm As New Regex("(?:\[(?<col>[^\]]+)\]|(?<col>\w+))\s*(?:(?<isnot>Is\s+Not\s+Null)|<>\s*Null)", RegexOptions.IgnoreCase)
 
         Private ReadOnly strSql As String
         Private ReadOnly cn As OleDbConnection
@@ -151,14 +152,17 @@ Namespace System.Data.OleDb
                 src.Rows.Add(values)
             Next
 
-            ' WHERE: a row is kept where any named cell is not empty.
+            ' WHERE: a row is kept where any Is Not Null term's cell is not empty; a comparison with
+            ' Null is never true.
             Dim lstWhere As New List(Of DataColumn)
+            Dim blnWhere As Boolean = False
             If m.Groups("where").Success Then
                 Dim strRest As String = TermForm.Replace(m.Groups("where").Value, "")
                 If Not Regex.IsMatch(strRest, "^(\s*OR\s*)*$", RegexOptions.IgnoreCase) Then Throw New NotSupportedException("Condition not supported: " & m.Groups("where").Value)
                 For Each t As Match In TermForm.Matches(m.Groups("where").Value)
                     If Not src.Columns.Contains(t.Groups("col").Value) Then Throw New InvalidOperationException("No value given for one or more required parameters.")
-                    lstWhere.Add(src.Columns(t.Groups("col").Value))
+                    If t.Groups("isnot").Success Then lstWhere.Add(src.Columns(t.Groups("col").Value))
+                    blnWhere = True
                 Next
             End If
 
@@ -201,7 +205,7 @@ Namespace System.Data.OleDb
             Next
 
             For Each dr As DataRow In src.Rows
-                If lstWhere.Count > 0 AndAlso lstWhere.All(Function(dc) IsDBNull(dr(dc))) Then Continue For
+                If blnWhere AndAlso lstWhere.All(Function(dc) IsDBNull(dr(dc))) Then Continue For
                 result.Rows.Add(lstSources.Select(Function(s) If(TypeOf s Is DataColumn, dr(CType(s, DataColumn)), s)).ToArray())
             Next
             Return New OleDbDataReader(result.CreateDataReader())

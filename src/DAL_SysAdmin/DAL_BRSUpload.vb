@@ -49,18 +49,18 @@ Public Class DAL_BRSUpload : Inherits MarshalByRefObject
         End Try
     End Function
     ''' <summary>
-    ''' Returns a three-element array with only element 0 set: "-1" after the bulk copy completes,
-    ''' "0" otherwise. The array is a field shared by all calls on this instance.
+    ''' Returns a three-element array with only element 0 set: "-1" after the bulk copy completes;
+    ''' a failed copy throws. The array is a field shared by all calls on this instance.
     ''' </summary>
     Public Function FnInsertData(ByVal strXml As String, _
                  ByVal filepath As String, ByVal flag As String, _
                  ByVal CycleId As String, ByVal valuedt As String, _
                  ByVal filename As String) As String()
+        Dim Con As New OleDb.OleDbConnection
         Try
 
             Dim ParamCol As Collection
             Dim ColName As Collection
-            Dim Con As New OleDb.OleDbConnection
 
             ' With no file path nothing is parsed, opened or copied, and "0" is returned.
             If filepath <> "" Then
@@ -115,7 +115,7 @@ Public Class DAL_BRSUpload : Inherits MarshalByRefObject
                           "'1' as Micr,'1' as TPSLId" & _
                           ",'1' as [Status]" & _
                           "  " & _
-                            " FROM [Sheet1$]  where [CREDIT]<>Null OR [DEBIT]<>Null OR [COD_ACCT_NO]<>Null OR [REF_CHQ_NO]<>Null"
+                            " FROM [Sheet1$]  where [CREDIT] Is Not Null OR [DEBIT] Is Not Null OR [COD_ACCT_NO] Is Not Null OR [REF_CHQ_NO] Is Not Null"
                 cmd = New OleDb.OleDbCommand(strexpnc, Con)
                 Using dr As DbDataReader = cmd.ExecuteReader
 
@@ -153,11 +153,10 @@ Public Class DAL_BRSUpload : Inherits MarshalByRefObject
                             dr.Close()
                             p_Result = -1
                         Catch ex As Exception
-                            MsgBox(ex.ToString)
+                            Throw
                         End Try
                     End Using
                 End Using
-                Con.Close()
                 If p_Result >= 1 Or p_Result = -1 Then
                     StrLclRet(0) = "-1"
                 Else
@@ -173,6 +172,7 @@ Public Class DAL_BRSUpload : Inherits MarshalByRefObject
         Catch
             Throw
         Finally
+            Con.Close()
         End Try
     End Function
     Public Property ScrXmlSchema() As String

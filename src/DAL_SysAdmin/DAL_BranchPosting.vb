@@ -50,7 +50,7 @@ Public Class DAL_BranchPosting : Inherits MarshalByRefObject
     End Function
     ''' <summary>
     ''' Returns a three-element array of which only element 0 is set: "-1" after the bulk copy
-    ''' completes, "0" otherwise. StrLclRet is a field, so every call on this instance returns the
+    ''' completes; a failed copy throws. StrLclRet is a field, so every call on this instance returns the
     ''' same array. Each parameter after filename is written into every row as a constant column.
     ''' </summary>
     Public Function FnInsertData(ByVal strXml As String, _
@@ -67,11 +67,11 @@ Public Class DAL_BranchPosting : Inherits MarshalByRefObject
            ByVal AcctID As String, _
            ByVal Remarks As String _
                  ) As String()
+        Dim Con As New OleDb.OleDbConnection
         Try
 
             Dim ParamCol As Collection
             Dim ColName As Collection
-            Dim Con As New OleDb.OleDbConnection
 
             ' With no file path nothing is parsed, opened or copied, and "0" is returned.
             If filepath <> "" Then
@@ -137,7 +137,7 @@ Public Class DAL_BranchPosting : Inherits MarshalByRefObject
                           "'1' as Micr,'1' as TPSLId" & _
                           ",[Status]" & _
                           "  " & _
-                            " FROM [Sheet1$]  where [RODebitGL]<>Null OR  [ROCreditGL]<>Null OR [BrID]<>Null OR [BrDebitGL]<>Null OR [BrCreditGL]<>Null OR  [Amount]<>Null OR [busnsdt]<>Null OR [AcctID]<>Null OR [Remarks]<>Null "
+                            " FROM [Sheet1$]  where [RODebitGL] Is Not Null OR  [ROCreditGL] Is Not Null OR [BrID] Is Not Null OR [BrDebitGL] Is Not Null OR [BrCreditGL] Is Not Null OR  [Amount] Is Not Null OR [busnsdt] Is Not Null OR [AcctID] Is Not Null OR [Remarks] Is Not Null "
                 cmd = New OleDb.OleDbCommand(strexpnc, Con)
                 Using dr As DbDataReader = cmd.ExecuteReader
 
@@ -173,12 +173,11 @@ Public Class DAL_BranchPosting : Inherits MarshalByRefObject
                             dr.Close()
                             p_Result = -1
                         Catch ex As Exception
-                            MsgBox(ex.ToString)
+                            Throw
                         End Try
                     End Using
                 End Using
                 ' Closed only after both Using blocks have released the reader and the bulk copy.
-                Con.Close()
                 If p_Result >= 1 Or p_Result = -1 Then
                     StrLclRet(0) = "-1"
                 Else
@@ -194,6 +193,7 @@ Public Class DAL_BranchPosting : Inherits MarshalByRefObject
         Catch
             Throw
         Finally
+            Con.Close()
         End Try
     End Function
     Public Property ScrXmlSchema() As String

@@ -65,13 +65,13 @@ Public Class DAL_CoroacctUp
     Dim datast As DataSet
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
     ''' <summary>
-    ''' Returns StrLclRet, whose element 0 is "-1" on success and "0" otherwise; the other elements
+    ''' Returns StrLclRet, whose element 0 is "-1" on success, and a failed copy throws; the other elements
     ''' are not set here. An empty or Nothing filepath returns "0" at once, because VB treats
     ''' Nothing as equal to "".
     ''' </summary>
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+        Dim cn As New System.Data.OleDb.OleDbConnection
         Try
-            Dim cn As New System.Data.OleDb.OleDbConnection
             If filepath <> "" Then
                 Dim StrBrid As New Collection
                 Dim sttime As New Collection
@@ -105,7 +105,7 @@ Public Class DAL_CoroacctUp
                 ' OLE DB binds "?" markers by position, not by name. The AddWithValue calls below
                 ' must stay in marker order: CrtdDt, CrtdBy, filename, Cycleid, AllowRundt,
                 ' Valuedt, Duedt.
-                Dim strsql As String = "SELECT [Brid],[Acctid],[Emi_Deduction_yes],[Proof_Available(Yes Proof Available/Proof will be obtained)],? As CrtdDt ,? As CrtdBy ,? As filename ,? as Cycleid,? as AllowRundt, ? as Valuedt,? as Duedt  FROM [Sheet1$]  where [Brid]<>Null OR [Acctid]<>Null OR [Emi_Deduction_yes]<>Null"
+                Dim strsql As String = "SELECT [Brid],[Acctid],[Emi_Deduction_yes],[Proof_Available(Yes Proof Available/Proof will be obtained)],? As CrtdDt ,? As CrtdBy ,? As filename ,? as Cycleid,? as AllowRundt, ? as Valuedt,? as Duedt  FROM [Sheet1$]  where [Brid] Is Not Null OR [Acctid] Is Not Null OR [Emi_Deduction_yes] Is Not Null"
                 Dim oledbconn As New System.Data.OleDb.OleDbCommand(strsql, cn)
                 ' CrtdDt, AllowRundt, Valuedt and Duedt all carry valuedt, and a Nothing argument
                 ' is sent as "".
@@ -139,17 +139,16 @@ Public Class DAL_CoroacctUp
                         Try
                             bulkcopy.WriteToServer(dr)
                             dr.Close()
-                            ' -1 is the success marker tested below. A failed write is shown in a
-                            ' message box and not rethrown, so p_Result keeps its earlier value.
+                            ' -1 is the success marker tested below. A failed write is rethrown to
+                            ' the caller.
                             p_Result = -1
                         Catch s As Exception
-                            MsgBox(s.ToString)
+                            Throw
                         End Try
 
 
                     End Using
                 End Using
-                cn.Close()
                 If p_Result >= 1 Or p_Result = -1 Then
                     StrLclRet(0) = "-1"
                     Return StrLclRet
@@ -165,6 +164,7 @@ Public Class DAL_CoroacctUp
         Catch ex As Exception
             Throw
         Finally
+            cn.Close()
 
         End Try
 

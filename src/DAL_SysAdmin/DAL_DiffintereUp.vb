@@ -61,12 +61,12 @@ Public Class DAL_DiffintereUp
     Dim datast As DataSet
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
     ''' <summary>
-    ''' Element 0 of the returned array is "-1" on success and "0" otherwise. An empty or Nothing
+    ''' Element 0 of the returned array is "-1" on success, and a failed copy throws. An empty or Nothing
     ''' filepath returns "0" without opening the workbook.
     ''' </summary>
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+        Dim cn As New System.Data.OleDb.OleDbConnection
         Try
-            Dim cn As New System.Data.OleDb.OleDbConnection
             If filepath <> "" Then
                 Dim StrTime As New Collection
                 Dim sttime As New Collection
@@ -99,7 +99,7 @@ Public Class DAL_DiffintereUp
                 cn.Open()
                 ' The "?" markers are bound by position, so the parameters below must keep this
                 ' order: Filename, Cycleid, AllowRundt, Valuedt, Duedt.
-                Dim strsql As String = "SELECT Brid,Prdid,Acctid,Amount,Txntype,? As Filename ,? as Cycleid,? as AllowRundt, ? as Valuedt,? as Duedt  FROM [Sheet1$]  where [Brid]<>Null OR  [Prdid]<>Null OR [Acctid]<>Null"
+                Dim strsql As String = "SELECT Brid,Prdid,Acctid,Amount,Txntype,? As Filename ,? as Cycleid,? as AllowRundt, ? as Valuedt,? as Duedt  FROM [Sheet1$]  where [Brid] Is Not Null OR  [Prdid] Is Not Null OR [Acctid] Is Not Null"
                 Dim oledbconn As New System.Data.OleDb.OleDbCommand(strsql, cn)
                 oledbconn.Parameters.AddWithValue("@Filename", If(filename, ""))
                 oledbconn.Parameters.AddWithValue("@Cycleid", If(CycleId, ""))
@@ -131,16 +131,15 @@ Public Class DAL_DiffintereUp
                             bulkcopy.WriteToServer(dr)
                             dr.Close()
                             ' Only a completed write sets the -1 success marker; a failure is
-                            ' shown in a message box and not rethrown.
+                            ' rethrown to the caller.
                             p_Result = -1
                         Catch s As Exception
-                            MsgBox(s.ToString)
+                            Throw
                         End Try
 
 
                     End Using
                 End Using
-                cn.Close()
                 If p_Result >= 1 Or p_Result = -1 Then
                     StrLclRet(0) = "-1"
                     Return StrLclRet
@@ -156,6 +155,7 @@ Public Class DAL_DiffintereUp
         Catch ex As Exception
             Throw
         Finally
+            cn.Close()
 
         End Try
 

@@ -61,12 +61,12 @@ Public Class DAL_ECSUpload
     Dim datast As DataSet
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
     ''' <summary>
-    ''' Element 0 of the returned array is "-1" on success and "0" otherwise. An empty or Nothing
+    ''' Element 0 of the returned array is "-1" on success, and a failed copy throws. An empty or Nothing
     ''' filepath returns "0" at once.
     ''' </summary>
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+        Dim cn As New System.Data.OleDb.OleDbConnection
         Try
-            Dim cn As New System.Data.OleDb.OleDbConnection
             If filepath <> "" Then
                 Dim StrTime As New Collection
                 Dim sttime As New Collection
@@ -97,7 +97,7 @@ Public Class DAL_ECSUpload
                 cn.Open()
                 ' SELECT * brings in every sheet column, but with explicit mappings only the
                 ' mapped columns reach the table. Micr and TPSLId are always the literal '1'.
-                Dim strsql As String = "SELECT *,? As FileName ,? as CycleId,? as ValueDt, ? as EcsRunDt,? as DueDt,'1' as Micr,'1' as TPSLId,[Status]   FROM [Sheet1$]  where [Amount]<>Null OR  [Consumercode]<>Null OR [Branch]<>Null OR [CustomerName]<>Null or [Status]<>Null"
+                Dim strsql As String = "SELECT *,? As FileName ,? as CycleId,? as ValueDt, ? as EcsRunDt,? as DueDt,'1' as Micr,'1' as TPSLId,[Status]   FROM [Sheet1$]  where [Amount] Is Not Null OR  [Consumercode] Is Not Null OR [Branch] Is Not Null OR [CustomerName] Is Not Null or [Status] Is Not Null"
                 Dim oledbconn As New System.Data.OleDb.OleDbCommand(strsql, cn)
                 ' Parameters bind to the "?" markers by position: FileName, CycleId, ValueDt,
                 ' EcsRunDt, DueDt. Reordering these calls shifts values into the wrong columns.
@@ -130,17 +130,16 @@ Public Class DAL_ECSUpload
                         Try
                             bulkcopy.WriteToServer(dr)
                             dr.Close()
-                            ' -1 is set only after WriteToServer completes; a failure is shown in
-                            ' a message box and not rethrown.
+                            ' -1 is set only after WriteToServer completes; a failure is rethrown
+                            ' to the caller.
                             p_Result = -1
                         Catch s As Exception
-                            MsgBox(s.ToString)
+                            Throw
                         End Try
 
 
                     End Using
                 End Using
-                cn.Close()
                 If p_Result >= 1 Or p_Result = -1 Then
                     StrLclRet(0) = "-1"
                     Return StrLclRet
@@ -156,6 +155,7 @@ Public Class DAL_ECSUpload
         Catch ex As Exception
             Throw
         Finally
+            cn.Close()
         End Try
 
     End Function

@@ -75,14 +75,14 @@ Namespace DAL_SysAdmin
 
 
         ''' <summary>
-        ''' Element 0 of the result is "-1" when the bulk copy finished and "0" otherwise. An empty
+        ''' Element 0 of the result is "-1" when the bulk copy finished; a failed copy throws. An empty
         ''' filepath returns "0" without reading the XML or touching either database.
         ''' </summary>
         Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String,
       ByVal CycleId As String, ByVal filename As String) As String()
+            Dim MyConnection As OleDbConnection = New OleDbConnection
             Try
 
-                Dim MyConnection As OleDbConnection = New OleDbConnection
 
                 Dim CustCodeIDColln, ValCustCodeIDColln As Collection
                 Dim strSrcSql As String
@@ -140,7 +140,7 @@ Namespace DAL_SysAdmin
                     ' Single quotes are doubled so that a value stays inside its SQL literal; a
                     ' file named O'Neil.xls becomes 'O''Neil.xls'. The business date fills both
                     ' BusnsDt and ValueDt, and every row gets Status 'N'.
-                    strSrcSql = "SELECT '" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(Busdate, "'", "''") & "' as BusnsDt,'" & Replace(Busdate, "'", "''") & "' as  ValueDt,'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$]  where [BranchName]<>Null OR  [AccountNumber]<>Null OR [Debit]<>Null OR [GLHeadId]<>Null OR [Credit]<>Null"
+                    strSrcSql = "SELECT '" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(Busdate, "'", "''") & "' as BusnsDt,'" & Replace(Busdate, "'", "''") & "' as  ValueDt,'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$]  where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
 
                     MyCommand = New OleDbCommand(strSrcSql, MyConnection)
                     dr = MyCommand.ExecuteReader
@@ -165,18 +165,17 @@ Namespace DAL_SysAdmin
                             sbc.ColumnMappings.Add("ChequeNo", "ChequeNo")
 
                             sbc.DestinationTableName = "LON_tSweepINOUTData"
-                            ' If the copy fails, the message box shows the error and nothing is
-                            ' rethrown, so p_Result is not set in this call.
+                            ' If the copy fails, the error is rethrown to the caller and p_Result
+                            ' is not set in this call.
                             Try
                                 sbc.WriteToServer(dr)
                                 dr.Close()
                                 p_Result = -1
                             Catch ex As Exception
-                                MsgBox(ex.ToString)
+                                Throw
                             End Try
                         End Using
                     End Using
-                    MyConnection.Close()
 
 
                     ' Only -1 or a positive p_Result is reported to the caller as "-1".
@@ -195,6 +194,7 @@ Namespace DAL_SysAdmin
             Catch ex As Exception
                 Throw
             Finally
+                MyConnection.Close()
 
             End Try
         End Function

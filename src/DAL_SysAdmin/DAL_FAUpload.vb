@@ -74,12 +74,12 @@ Namespace DAL_SysAdmin
 
 
         ''' <summary>
-        ''' Returns "-1" in element 0 after a completed bulk copy and "0" otherwise. An empty
+        ''' Returns "-1" in element 0 after a completed bulk copy; a failed copy throws. An empty
         ''' filepath returns "0" straight away.
         ''' </summary>
         Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+            Dim MyConnection As OleDbConnection = New OleDbConnection
             Try
-                Dim MyConnection As OleDbConnection = New OleDbConnection
 
                 Dim CustCodeIDColln, ValCustCodeIDColln As Collection
                 Dim strSrcSql As String
@@ -130,7 +130,7 @@ Namespace DAL_SysAdmin
                     ' Column names that contain spaces need brackets. The FileName column stores
                     ' the full filepath, with each single quote doubled so the path stays inside
                     ' its SQL literal.
-                    strSrcSql = "Select [Amount],[Loan No],[Staff No],[Name of the Employee],[Narration],'" & Replace(filepath, "'", "''") & "' As FileName from [Sheet1$] where  [Amount]<>Null OR [Loan No]<>Null OR[Staff No]<>Null OR[Name of the Employee]<>Null OR [Narration]<> Null"
+                    strSrcSql = "Select [Amount],[Loan No],[Staff No],[Name of the Employee],[Narration],'" & Replace(filepath, "'", "''") & "' As FileName from [Sheet1$] where  [Amount] Is Not Null OR [Loan No] Is Not Null OR[Staff No] Is Not Null OR[Name of the Employee] Is Not Null OR [Narration] Is Not Null"
                     MyCommand = New OleDbCommand(strSrcSql, MyConnection)
 
 
@@ -152,19 +152,18 @@ Namespace DAL_SysAdmin
                             sbc.ColumnMappings.Add("FileName", "FileName")
 
                             sbc.DestinationTableName = "Lon_tFAdata"
-                            ' A failure is only shown in a message box and is not rethrown, so
-                            ' p_Result is left unchanged by this call.
+                            ' A failure is rethrown to the caller, so the status below is never
+                            ' read for it.
                             Try
                                 sbc.WriteToServer(dr)
                                 dr.Close()
                                 p_Result = -1
                             Catch ex As Exception
-                                MsgBox(ex.ToString)
+                                Throw
                             End Try
                         End Using
                     End Using
 
-                    MyConnection.Close()
 
                     ' Only -1 or a positive p_Result is reported to the caller as "-1".
                     If p_Result >= 1 Or p_Result = -1 Then
@@ -182,6 +181,7 @@ Namespace DAL_SysAdmin
             Catch ex As Exception
                 Throw
             Finally
+                MyConnection.Close()
 
             End Try
         End Function

@@ -49,12 +49,12 @@ Public Class DAL_FutureMarkingUpld
 
     ''' <summary>
     ''' Loads the sheet at filepath into DEP_TPAYMENTFILEUPLOAD and returns StrLclRet with "-1" in
-    ''' element 0 on success and "0" otherwise. An empty filepath returns "0" without opening any
+    ''' element 0 on success; a failed copy throws. An empty filepath returns "0" without opening any
     ''' file or connection.
     ''' </summary>
     Public Function FnInsertData_new(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String, ByVal BankCode As String, ByVal RefBank As String) As String()
+        Dim cnn As New System.Data.OleDb.OleDbConnection
         Try
-            Dim cnn As New System.Data.OleDb.OleDbConnection
             Dim sqlcol As Collection
             Dim tblcol As Collection
             Dim dataread As Data.DataSet
@@ -93,7 +93,7 @@ Public Class DAL_FutureMarkingUpld
                 End If
                 cnn.Open()
                 'Modify the query according to the file uploaded
-                query = "SELECT *,'" + Replace(filename, "'", "''") + "' As FileName ,'" + Replace(CycleId, "'", "''") + "' as CycleId,'" + Replace(valuedt, "'", "''") + "' as PrcsDT,[FDRNO],[FolioNo],[DepstartDt],[DepAmt],[MatDt],[MatAmt],[ClosureType],[URN],[DocID],[RequestDate],[PaymentDate],[NetAmt],[PayTo],[PayeeName],[PayeePANNo],[BankAcct],[BankName],[BranchName],[MICR],[IFSC],[SchemeType],[Remarks],[Tat],[ReasonforDelay]   FROM [Sheet1$] " & " where [FDRNO]<>Null"
+                query = "SELECT *,'" + Replace(filename, "'", "''") + "' As FileName ,'" + Replace(CycleId, "'", "''") + "' as CycleId,'" + Replace(valuedt, "'", "''") + "' as PrcsDT,[FDRNO],[FolioNo],[DepstartDt],[DepAmt],[MatDt],[MatAmt],[ClosureType],[URN],[DocID],[RequestDate],[PaymentDate],[NetAmt],[PayTo],[PayeeName],[PayeePANNo],[BankAcct],[BankName],[BranchName],[MICR],[IFSC],[SchemeType],[Remarks],[Tat],[ReasonforDelay]   FROM [Sheet1$] " & " where [FDRNO] Is Not Null"
                 command = New OleDb.OleDbCommand(query, cnn)
                 Using dataread4 As DbDataReader = command.ExecuteReader()
 
@@ -140,20 +140,18 @@ Public Class DAL_FutureMarkingUpld
                         bulkCopy.DestinationTableName = "DEP_TPAYMENTFILEUPLOAD"
 
                         Try
-                            ' p_Result is set to -1 only after a completed copy. A failed copy
-                            ' shows the error and leaves p_Result as it was, and the status below
-                            ' is read from it.
+                            ' p_Result is set to -1 only after a completed copy, and the status
+                            ' below is read from it. A failed copy is rethrown to the caller.
                             bulkCopy.WriteToServer(dataread4)
                             dataread4.Close()
                             p_Result = -1
                         Catch ex As Exception
-                            MsgBox(ex.ToString)
+                            Throw
                         End Try
 
                     End Using
                 End Using
 
-                cnn.Close()
                 ' Only element 0 of StrLclRet is set here. The other elements keep whatever an
                 ' earlier call left in this shared field.
                 If p_Result >= 1 Or p_Result = -1 Then
@@ -172,6 +170,7 @@ Public Class DAL_FutureMarkingUpld
         Catch ex As Exception
             Throw
         Finally
+            cnn.Close()
         End Try
     End Function
 
@@ -180,8 +179,8 @@ Public Class DAL_FutureMarkingUpld
     ''' query and mappings must be kept identical in both.
     ''' </summary>
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+        Dim cnn As New System.Data.OleDb.OleDbConnection
         Try
-            Dim cnn As New System.Data.OleDb.OleDbConnection
             Dim sqlcol As Collection
             Dim tblcol As Collection
             Dim dataread As Data.DataSet
@@ -218,7 +217,7 @@ Public Class DAL_FutureMarkingUpld
                 End If
                 cnn.Open()
                 'Modify the query according to the file uploaded
-                query = "SELECT *,'" + Replace(filename, "'", "''") + "' As FileName ,'" + Replace(CycleId, "'", "''") + "' as CycleId,'" + Replace(valuedt, "'", "''") + "' as PrcsDT,[FDRNO],[FolioNo],[DepstartDt],[DepAmt],[MatDt],[MatAmt],[ClosureType],[URN],[DocID],[RequestDate],[PaymentDate],[NetAmt],[PayTo],[PayeeName],[PayeePANNo],[BankAcct],[BankName],[BranchName],[MICR],[IFSC],[SchemeType],[Remarks],[Tat],[ReasonforDelay]   FROM [Sheet1$] " & " where [FDRNO]<>Null"
+                query = "SELECT *,'" + Replace(filename, "'", "''") + "' As FileName ,'" + Replace(CycleId, "'", "''") + "' as CycleId,'" + Replace(valuedt, "'", "''") + "' as PrcsDT,[FDRNO],[FolioNo],[DepstartDt],[DepAmt],[MatDt],[MatAmt],[ClosureType],[URN],[DocID],[RequestDate],[PaymentDate],[NetAmt],[PayTo],[PayeeName],[PayeePANNo],[BankAcct],[BankName],[BranchName],[MICR],[IFSC],[SchemeType],[Remarks],[Tat],[ReasonforDelay]   FROM [Sheet1$] " & " where [FDRNO] Is Not Null"
                 command = New OleDb.OleDbCommand(query, cnn)
                 Using dataread4 As DbDataReader = command.ExecuteReader()
 
@@ -261,19 +260,18 @@ Public Class DAL_FutureMarkingUpld
                         bulkCopy.DestinationTableName = "DEP_TPAYMENTFILEUPLOAD"
 
                         Try
-                            ' p_Result becomes -1 only when the copy completes. On an exception it
-                            ' keeps its previous value.
+                            ' p_Result becomes -1 only when the copy completes. An exception is
+                            ' rethrown to the caller.
                             bulkCopy.WriteToServer(dataread4)
                             dataread4.Close()
                             p_Result = -1
                         Catch ex As Exception
-                            MsgBox(ex.ToString)
+                            Throw
                         End Try
 
                     End Using
                 End Using
 
-                cnn.Close()
                 If p_Result >= 1 Or p_Result = -1 Then
                     StrLclRet(0) = "-1"
                 Else
@@ -290,6 +288,7 @@ Public Class DAL_FutureMarkingUpld
         Catch ex As Exception
             Throw
         Finally
+            cnn.Close()
         End Try
     End Function
 

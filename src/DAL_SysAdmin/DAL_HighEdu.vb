@@ -62,8 +62,8 @@ Public Class DAL_HighEdu
     End Function
 
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal filename As String) As String()
+        Dim conn2 As New OleDbConnection
         Try
-            Dim conn2 As New OleDbConnection
             ' In Visual Basic a Nothing path compares equal to "", so it also takes the else
             ' branch and returns "0" without opening any file.
             If filepath <> "" Then                  '''CHECK FILE PATH
@@ -114,7 +114,7 @@ Public Class DAL_HighEdu
                 ' is not one of the columns checked in the WHERE clause.
                 Sqlquery = "SELECT '" & Replace(filename, "'", "''") & "' As FileName ," & "'" & Replace(busnsDt, "'", "''") & "' as BusnsDt,'" & Replace(busnsDt, "'", "''") & "' as  ValueDt" _
                                 & ",'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$] " _
-                                & " where [BranchName]<>Null OR  [AccountNumber]<>Null OR [Debit]<>Null OR [GLHeadId]<>Null OR [Credit]<>Null"
+                                & " where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
                 odbcommand = New OleDbCommand(Sqlquery, conn2)
                 Using dr As DbDataReader = odbcommand.ExecuteReader()
                     Dim connn As String = ObjDb1.FuncGetConnString()
@@ -140,11 +140,10 @@ Public Class DAL_HighEdu
                             ' This is reached only when WriteToServer returned without throwing.
                             p_Result = -1
                         Catch ex As Exception
-                            MsgBox(ex.ToString)
+                            Throw
                         End Try
                     End Using
                 End Using
-                conn2.Close()
 
                 ' Only slot 0 of the three-element result array is set here.
                 If p_Result >= 1 Or p_Result = -1 Then
@@ -161,6 +160,7 @@ Public Class DAL_HighEdu
         Catch ex As Exception
             Throw
         Finally
+            conn2.Close()
 
         End Try
     End Function

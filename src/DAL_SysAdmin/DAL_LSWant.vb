@@ -62,8 +62,8 @@ Public Class DAL_LSWant
     End Function
 
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String, ByVal OprBrID As String, ByVal BusnDt As String) As String()
+        Dim conn2 As New OleDbConnection
         Try
-            Dim conn2 As New OleDbConnection
             ' In Visual Basic a Nothing path compares equal to "", so it also takes the else
             ' branch and returns "0" without opening any file.
             If filepath <> "" Then                  '''CHECK FILE PATH
@@ -116,13 +116,13 @@ Public Class DAL_LSWant
                                 & "'" & Replace(UsrId, "'", "''") & "' As CrtdBy," _
                                 & "'" & Replace(Datetime, "'", "''") & "' As CrtdDt" & ",'N' As Approved,'N' As Rejected,'" _
                                 & Replace(OprBrID, "'", "''") & "' As OprBrID,'" & Replace(BusnDt, "'", "''") & "' As BusnDt" _
-                                & " from [Sheet1$] where  [Branch ID]<>Null OR" _
-                                & "[Transaction Date]<>Null OR" _
-                                & "[Value Date]<>Null OR" _
-                                & "[Cheque No]<>Null OR" _
-                                & "[Description(As Per Pass Sheet)]<>Null OR" _
-                                & "[Credit]<>Null OR" _
-                                & "[Bank account No]<>Null"
+                                & " from [Sheet1$] where  [Branch ID] Is Not Null OR" _
+                                & "[Transaction Date] Is Not Null OR" _
+                                & "[Value Date] Is Not Null OR" _
+                                & "[Cheque No] Is Not Null OR" _
+                                & "[Description(As Per Pass Sheet)] Is Not Null OR" _
+                                & "[Credit] Is Not Null OR" _
+                                & "[Bank account No] Is Not Null"
 
                 odbcommand = New OleDbCommand(Sqlquery, conn2)
                 Using dr As DbDataReader = odbcommand.ExecuteReader()
@@ -156,11 +156,10 @@ Public Class DAL_LSWant
                             ' This is reached only when WriteToServer returned without throwing.
                             p_Result = -1
                         Catch ex As Exception
-                            MsgBox(ex.ToString)
+                            Throw
                         End Try
                     End Using
                 End Using
-                conn2.Close()
 
                 ' Only slot 0 of the three-element result array is set here.
                 If p_Result >= 1 Or p_Result = -1 Then
@@ -177,6 +176,7 @@ Public Class DAL_LSWant
         Catch ex As Exception
             Throw
         Finally
+            conn2.Close()
 
         End Try
     End Function

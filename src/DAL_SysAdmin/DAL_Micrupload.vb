@@ -63,8 +63,8 @@ Public Class DAL_Micrupload
     End Function
 
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal filename As String) As String()
+        Dim conn2 As New OleDbConnection
         Try
-            Dim conn2 As New OleDbConnection
             ' In Visual Basic a Nothing path compares equal to "", so it also takes the else
             ' branch and returns "0" without opening any file.
             If filepath <> "" Then                  '''CHECK FILE PATH
@@ -113,8 +113,8 @@ Public Class DAL_Micrupload
                 ' The file name and business date are inlined as string literals. Doubling each
                 ' single quote keeps a value such as Q1'A.xls inside its literal as 'Q1''A.xls'.
                 Sqlquery = "SELECT '" & Replace(filename, "'", "''") & "' As FileName ," & "'" & Replace(busnsDt, "'", "''") & "' as  ValueDt" _
-                                & ", [MICR],[BANKNAME],[BRANCHADDRESS],[LOCATION] from [Sheet1$]  where [MICR]<>Null OR  [BANKNAME]<>Null" _
-                                & " OR [BRANCHADDRESS]<>Null OR [LOCATION]<>Null"
+                                & ", [MICR],[BANKNAME],[BRANCHADDRESS],[LOCATION] from [Sheet1$]  where [MICR] Is Not Null OR  [BANKNAME] Is Not Null" _
+                                & " OR [BRANCHADDRESS] Is Not Null OR [LOCATION] Is Not Null"
                 odbcommand = New OleDbCommand(Sqlquery, conn2)
                 Using dr As DbDataReader = odbcommand.ExecuteReader()
                     Dim connn As String = ObjDb1.FuncGetConnString()
@@ -136,11 +136,10 @@ Public Class DAL_Micrupload
                             ' This is reached only when WriteToServer returned without throwing.
                             p_Result = -1
                         Catch ex As Exception
-                            MsgBox(ex.ToString)
+                            Throw
                         End Try
                     End Using
                 End Using
-                conn2.Close()
 
                 ' Only slot 0 of the three-element result array is set here.
                 If p_Result >= 1 Or p_Result = -1 Then
@@ -157,6 +156,7 @@ Public Class DAL_Micrupload
         Catch ex As Exception
             Throw
         Finally
+            conn2.Close()
 
         End Try
     End Function

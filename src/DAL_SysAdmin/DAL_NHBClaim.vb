@@ -51,8 +51,8 @@ Public Class DAL_NHBClaim
     ''' reading the XML or the file.
     ''' </summary>
     Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+        Dim cnOLEDB As New System.Data.OleDb.OleDbConnection
         Try
-            Dim cnOLEDB As New System.Data.OleDb.OleDbConnection
             If filepath <> "" Then
                 Dim ColAcctID, ColChequeNo As New Collection
                 Dim ExLQuery, UsrId, MnuId, DateTime, UserTxnIDKey As String
@@ -87,7 +87,7 @@ Public Class DAL_NHBClaim
                 ' start as 'N'. Quotes are doubled so that an apostrophe stays inside its literal.
                 ExLQuery = "Select [Loan No],[Amount],[Narration],[Debit GL],'" & Replace(filepath, "'", "''") & "' As FileName,'" & Replace(valuedt, "'", "''") & "' As ValueDt," & _
                 "'" & Replace(UsrId, "'", "''") & "' As CrdtBy,'" & Replace(DateTime, "'", "''") & "' As CrdtDt,'N' As Approved,'N' As Rejected " & _
-                "from [Sheet1$] where  [Loan No]<>Null OR[Amount]<>Null OR[Narration]<>Null OR[Debit GL]<>Null"
+                "from [Sheet1$] where  [Loan No] Is Not Null OR[Amount] Is Not Null OR[Narration] Is Not Null OR[Debit GL] Is Not Null"
                 ExLCmd = New OleDbCommand(ExLQuery, cnOLEDB)
                 dataread = ExLCmd.ExecuteReader()
                 Using (dataread)
@@ -114,11 +114,10 @@ Public Class DAL_NHBClaim
                             dataread.Close()
                             p_Result = -1
                         Catch ex
-                            MsgBox(ex.ToString)
+                            Throw
                         End Try
                     End Using
                 End Using
-                cnOLEDB.Close()
                 ' p_Result is set to -1 only after WriteToServer returns. The caller then gets
                 ' "-1", and "0" otherwise.
                 If p_Result >= 1 Or p_Result = -1 Then
@@ -134,6 +133,7 @@ Public Class DAL_NHBClaim
         Catch
             Throw
         Finally
+            cnOLEDB.Close()
 
         End Try
     End Function

@@ -54,8 +54,8 @@ Public Class DAL_NachUpload
     ''' the XML or the file.
     ''' </summary>
     Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+        Dim cnOLEDB As New System.Data.OleDb.OleDbConnection
         Try
-            Dim cnOLEDB As New System.Data.OleDb.OleDbConnection
             If filepath <> "" Then
                 Dim ColAcctID, ColChequeNo As New Collection
                 Dim ExLQuery, UsrId, MnuId, DateTime, UserTxnIDKey As String
@@ -91,7 +91,7 @@ Public Class DAL_NachUpload
                 ' literal. Rows are read only from a sheet named Sheet1.
                 ExLQuery = "SELECT *,'" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(CycleId, "'", "''") & "' as CycleId,'" & Replace(valuedt, "'", "''") & "' as ValueDt, " & _
                 "'" & Replace(valuedt, "'", "''") & "' as EcsRunDt,'" & Replace(valuedt, "'", "''") & "' as DueDt  " & _
-                "FROM [Sheet1$]  where [AccountHolderName]<>Null OR  [ConsumerReferenceNumber]<>Null OR [UMNRno]<>Null OR [MandateStatus]<>Null"
+                "FROM [Sheet1$]  where [AccountHolderName] Is Not Null OR  [ConsumerReferenceNumber] Is Not Null OR [UMNRno] Is Not Null OR [MandateStatus] Is Not Null"
                 ExLCmd = New OleDbCommand(ExLQuery, cnOLEDB)
                 dataread = ExLCmd.ExecuteReader()
                 Using (dataread)
@@ -116,11 +116,10 @@ Public Class DAL_NachUpload
                             dataread.Close()
                             p_Result = -1
                         Catch ex
-                            MsgBox(ex.ToString)
+                            Throw
                         End Try
                     End Using
                 End Using
-                cnOLEDB.Close()
                 ' p_Result is set to -1 only after WriteToServer returns. The caller then gets
                 ' "-1", and "0" for any other value.
                 If p_Result >= 1 Or p_Result = -1 Then
@@ -136,6 +135,7 @@ Public Class DAL_NachUpload
         Catch
             Throw
         Finally
+            cnOLEDB.Close()
 
         End Try
     End Function

@@ -62,8 +62,8 @@ Public Class DAL_ROIUpload
     ''' </summary>
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String,
               ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+        Dim MyCon As New OleDbConnection
         Try
-            Dim MyCon As New OleDbConnection
 
             If filepath <> "" Then
 
@@ -108,7 +108,7 @@ Public Class DAL_ROIUpload
                 ' quoted literal.
                 SQL = "SELECT LoanAccountno,Name,ExistingRoi,RecommendedRoi,'" & Replace(filename, "'", "''") & "' As FileName ,'" _
                     & Replace(CycleId, "'", "''") & "' as CycleId,'" & Replace(valuedt, "'", "''") & "' as ValueDt, '" & Replace(valuedt, "'", "''") & "' as EcsRunDt,'" & Replace(valuedt, "'", "''") & _
-                    "' as DueDt  FROM [Sheet1$]  where [Name]<>Null OR  [LoanAccountno]<>Null OR [ExistingRoi]<>Null OR [RecommendedRoi]<>Null"
+                    "' as DueDt  FROM [Sheet1$]  where [Name] Is Not Null OR  [LoanAccountno] Is Not Null OR [ExistingRoi] Is Not Null OR [RecommendedRoi] Is Not Null"
 
                 MyCmd = New OleDbCommand(SQL, MyCon)
                 Using put As System.Data.Common.DbDataReader = MyCmd.ExecuteReader
@@ -130,19 +130,18 @@ Public Class DAL_ROIUpload
                             .DestinationTableName = "Lon_tRoidata"
 
                             ' The date columns arrive as text and must be in a form the
-                            ' destination accepts. Otherwise the write fails here and only a
-                            ' message box reports it.
+                            ' destination accepts. Otherwise the write fails here and the error
+                            ' is rethrown to the caller.
                             Try
                                 .WriteToServer(put)
                                 put.Close()
                                 p_Result = -1
                             Catch ex As Exception
-                                MsgBox(ex.ToString())
+                                Throw
                             End Try
                         End With
                     End Using
                 End Using
-                MyCon.Close()
                 If (p_Result >= 1) Or (p_Result = -1) Then
                     StrLclRet(0) = "-1"
 
@@ -158,6 +157,7 @@ Public Class DAL_ROIUpload
         Catch
             Throw
         Finally
+            MyCon.Close()
         End Try
     End Function
 #End Region

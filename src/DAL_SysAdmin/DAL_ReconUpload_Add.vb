@@ -52,8 +52,8 @@ Public Class DAL_ReconUpload_Add
     ''' the XML or the file.
     ''' </summary>
     Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+        Dim cnOLEDB As New System.Data.OleDb.OleDbConnection
         Try
-            Dim cnOLEDB As New System.Data.OleDb.OleDbConnection
             If filepath <> "" Then
                 Dim ColAcctID, ColChequeNo As New Collection
                 Dim ExLQuery, UsrId, MnuId, DateTime, UserTxnIDKey As String
@@ -86,7 +86,7 @@ Public Class DAL_ReconUpload_Add
                 ' Every sheet column is selected, plus FileName, CycleId and ValueDt constants
                 ' built from the arguments with quotes doubled. Rows are read only from Sheet1.
                 ExLQuery = "SELECT *,'" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(CycleId, "'", "''") & "' as CycleId,'" & Replace(valuedt, "'", "''") & "' as ValueDt  " & _
-                "FROM [Sheet1$]  where [BrID]<>Null OR  [TransactionDt]<>Null OR [Balance]<>Null"
+                "FROM [Sheet1$]  where [BrID] Is Not Null OR  [TransactionDt] Is Not Null OR [Balance] Is Not Null"
                 ExLCmd = New OleDbCommand(ExLQuery, cnOLEDB)
                 dataread = ExLCmd.ExecuteReader()
 
@@ -115,14 +115,13 @@ Public Class DAL_ReconUpload_Add
                             dataread.Close()
                             p_Result = -1
                         Catch ex
-                            MsgBox(ex.ToString)
+                            Throw
 
                         End Try
 
                     End Using
 
                 End Using
-                cnOLEDB.Close()
 
                 ' p_Result is set to -1 only after WriteToServer returns. The caller then gets
                 ' "-1", and "0" otherwise.
@@ -144,6 +143,7 @@ Public Class DAL_ReconUpload_Add
         Catch
             Throw
         Finally
+            cnOLEDB.Close()
 
         End Try
     End Function

@@ -62,8 +62,8 @@ Public Class DAL_RefinUpload
     ''' </summary>
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String,
               ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+        Dim MyCon As New OleDbConnection
         Try
-            Dim MyCon As New OleDbConnection
 
             If filepath <> "" Then
 
@@ -108,7 +108,7 @@ Public Class DAL_RefinUpload
                 ' The sheet must be named Sheet1. Doubling apostrophes keeps a path containing one
                 ' from ending the literal early. Every row gets the full path in a Filepath
                 ' column.
-                SQL = "SELECT *,'" & Replace(filepath, "'", "''") & "' As Filepath  FROM [Sheet1$]  where [Brid]<>Null OR  [RefAcctNo]<>Null OR [ClaimNo]<>Null OR [TxnAmt]<>Null or [Busndate]<>Null"
+                SQL = "SELECT *,'" & Replace(filepath, "'", "''") & "' As Filepath  FROM [Sheet1$]  where [Brid] Is Not Null OR  [RefAcctNo] Is Not Null OR [ClaimNo] Is Not Null OR [TxnAmt] Is Not Null or [Busndate] Is Not Null"
 
                 MyCmd = New OleDbCommand(SQL, MyCon)
                 Using put As System.Data.Common.DbDataReader = MyCmd.ExecuteReader
@@ -133,14 +133,13 @@ Public Class DAL_RefinUpload
                                 put.Close()
                                 p_Result = -1
                             Catch ex As Exception
-                                MsgBox(ex.ToString())
+                                Throw
 
                             End Try
 
                         End With
                     End Using
                 End Using
-                MyCon.Close()
                 If (p_Result >= 1) Or (p_Result = -1) Then
                     StrLclRet(0) = "-1"
 
@@ -156,6 +155,7 @@ Public Class DAL_RefinUpload
         Catch
             Throw
         Finally
+            MyCon.Close()
         End Try
     End Function
 #End Region

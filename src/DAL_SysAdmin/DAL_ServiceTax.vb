@@ -60,8 +60,8 @@ Public Class DAL_ServiceTax
     ''' </summary>
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String,
               ByVal flag As String, ByVal CycleId As String, ByVal filename As String) As String()
+        Dim MyCon As New OleDbConnection
         Try
-            Dim MyCon As New OleDbConnection
 
             If filepath <> "" Then
 
@@ -109,7 +109,7 @@ Public Class DAL_ServiceTax
                 ' doubled so they stay inside their quoted literals.
                 SQL = "SELECT '" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(BusnsDt, "'", "''") & "' as BusnsDt,'" & Replace(BusnsDt, "'", "''") & "' as  ValueDt,'N' as Status "
                 SQL = SQL & ", [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo]"
-                SQL = SQL & " from [Sheet1$]  where [BranchName]<>Null OR  [AccountNumber]<>Null OR [Debit]<>Null OR [GLHeadId]<>Null OR [Credit]<>Null"
+                SQL = SQL & " from [Sheet1$]  where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
 
                 MyCmd = New OleDbCommand(SQL, MyCon)
                 Using put As System.Data.Common.DbDataReader = MyCmd.ExecuteReader
@@ -132,21 +132,20 @@ Public Class DAL_ServiceTax
 
                             .DestinationTableName = "LON_tSweepINOUTData"
 
-                            ' An error here is shown in a message box and swallowed, so this call
-                            ' leaves p_Result untouched.
+                            ' An error here is rethrown to the caller, so this call leaves
+                            ' p_Result untouched.
                             Try
                                 .WriteToServer(put)
                                 put.Close()
                                 p_Result = -1
                             Catch ex As Exception
-                                MsgBox(ex.ToString())
+                                Throw
 
                             End Try
 
                         End With
                     End Using
                 End Using
-                MyCon.Close()
                 If (p_Result >= 1) Or (p_Result = -1) Then
                     StrLclRet(0) = "-1"
 
@@ -162,6 +161,7 @@ Public Class DAL_ServiceTax
         Catch
             Throw
         Finally
+            MyCon.Close()
         End Try
     End Function
 #End Region

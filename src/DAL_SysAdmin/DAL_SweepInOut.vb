@@ -57,14 +57,14 @@ Namespace DAL_SysAdmin
             End Try
         End Function
         ''' <summary>
-        ''' Returns a three-element array in which only element 0 is set: "-1" for success,
-        ''' otherwise "0". An empty filepath returns "0" without reading the request or the file.
+        ''' Returns a three-element array in which only element 0 is set: "-1" for success; a
+        ''' failed copy throws. An empty filepath returns "0" without reading the request or the file.
         ''' </summary>
         Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal filename As String) As String()
+            Dim conStr As OleDbConnection = New OleDbConnection()
             Try
 
 
-                Dim conStr As OleDbConnection = New OleDbConnection()
 
                 Dim cmd As OleDbCommand
                 If filepath <> "" Then
@@ -103,7 +103,7 @@ Namespace DAL_SysAdmin
                     ' Quotes are doubled so text values stay inside their SQL literals, e.g.
                     ' O'Neil.xls becomes 'O''Neil.xls'. The business date fills both BusnsDt and
                     ' ValueDt, and every row starts with Status 'N'.
-                    Dim str As String = "SELECT '" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(BSDT, "'", "''") & "' as BusnsDt,'" & Replace(BSDT, "'", "''") & "' as  ValueDt,'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$]  where [BranchName]<>Null OR  [AccountNumber]<>Null OR [Debit]<>Null OR [GLHeadId]<>Null OR [Credit]<>Null"
+                    Dim str As String = "SELECT '" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(BSDT, "'", "''") & "' as BusnsDt,'" & Replace(BSDT, "'", "''") & "' as  ValueDt,'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$]  where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
                     cmd = New OleDbCommand(str, conStr)
                     Using dr As System.Data.Common.DbDataReader = cmd.ExecuteReader()
 
@@ -128,20 +128,18 @@ Namespace DAL_SysAdmin
                             bulkCopy.ColumnMappings.Add("ChequeNo", "ChequeNo")
 
                             bulkCopy.DestinationTableName = "LON_tSweepINOUTData"
-                            ' A bulk copy failure is shown and swallowed here, so it never reaches
-                            ' the outer Catch.
+                            ' A bulk copy failure is rethrown here and again by the outer Catch.
                             Try
 
                                 bulkCopy.WriteToServer(dr)
                                 dr.Close()
                                 p_Result = -1
                             Catch ex As Exception
-                                MsgBox(ex.ToString)
+                                Throw
                             End Try
                         End Using
                     End Using
 
-                    conStr.Close()
 
                     ' In this class p_Result is only ever set to -1, after WriteToServer returns.
                     If p_Result >= 1 Or p_Result = -1 Then
@@ -164,6 +162,7 @@ Namespace DAL_SysAdmin
             Catch
                 Throw
             Finally
+                conStr.Close()
             End Try
 
         End Function

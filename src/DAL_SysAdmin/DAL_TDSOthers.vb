@@ -76,14 +76,14 @@ Namespace DAL_SysAdmin
         '''<param name="strXml">
         ''' strXml contains User ID and Unique ID in Entcol
         '''</param><remarks>
-        ''' if any error in insertion for any reason then function MsgBox show the details of error and returns back to commencing stage.
+        ''' if any error in insertion for any reason then the error is rethrown to the caller.
         '''</remarks>     
 
         Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal filename As String) As String()
             ' Bulk-loads sweep rows from Sheet1 of an Excel file into LON_tSweepINOUTData. Returns
             ' "0" in slot 0 when filepath is empty, otherwise the code from p_Result.
+            Dim objConnection As New OleDb.OleDbConnection
             Try
-                Dim objConnection As New OleDb.OleDbConnection
                 If (filepath <> "") Then
                     Dim colData As New Collection
                     Dim Coln1 As New Collection
@@ -125,7 +125,7 @@ Namespace DAL_SysAdmin
                     ' File name and cycle ID are inlined as SQL literals, so each single quote is
                     ' doubled to keep the literal closed. The sheet must be named Sheet1 and have
                     ' the six bracketed header names. Every row gets Status 'N'.
-                    Dim myData As String = "SELECT '" + Replace(filename, "'", "''") + "' As FileName ,'" & Replace(cycID, "'", "''") & "' as BusnsDt,'" & Replace(cycID, "'", "''") & "' as  ValueDt,'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$]  where [BranchName]<>Null OR  [AccountNumber]<>Null OR [Debit]<>Null OR [GLHeadId]<>Null OR [Credit]<>Null"
+                    Dim myData As String = "SELECT '" + Replace(filename, "'", "''") + "' As FileName ,'" & Replace(cycID, "'", "''") & "' as BusnsDt,'" & Replace(cycID, "'", "''") & "' as  ValueDt,'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$]  where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
                     Dim dbCommand As New OleDbCommand(myData, objConnection)
 
                     Using reader As Common.DbDataReader = dbCommand.ExecuteReader
@@ -162,13 +162,12 @@ Namespace DAL_SysAdmin
                                 reader.Close()
                                 p_Result = -1
                             Catch ex As System.Exception
-                                MsgBox(ex.ToString)
+                                Throw
 
                             End Try
                         End Using
                     End Using
 
-                    objConnection.Close()
 
 
                     ' -1 is set only after WriteToServer returns, and it maps to "-1" in slot 0.
@@ -190,6 +189,7 @@ Namespace DAL_SysAdmin
                 Throw
 
             Finally
+                objConnection.Close()
 
 
             End Try

@@ -59,15 +59,15 @@ Namespace DAL_SysAdmin
 
 
         ''' <summary>
-        ''' Returns a three-element array in which only element 0 is set: "-1" for success,
-        ''' otherwise "0". An empty filepath returns "0" without reading the request or the file.
+        ''' Returns a three-element array in which only element 0 is set: "-1" for success; a
+        ''' failed copy throws. An empty filepath returns "0" without reading the request or the file.
         ''' Unlike the sweep loader, this method takes the value date as a parameter.
         ''' </summary>
         Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+            Dim conStr As OleDbConnection = New OleDbConnection()
             Try
 
 
-                Dim conStr As OleDbConnection = New OleDbConnection()
 
                 Dim cmd As OleDbCommand
                 If filepath <> "" Then
@@ -106,7 +106,7 @@ Namespace DAL_SysAdmin
                     ' value is embedded as a literal with its quotes doubled, e.g. O'Neil becomes
                     ' 'O''Neil'. CrtdBy takes the user id and CrtdDt takes the request's
                     ' evDateTime text.
-                    Dim str As String = "SELECT [Branch Name],[Account ID],[Outstanding],[Borrower Name],[Borrower Mobile No],[Present ROI],[Bank name and ROI],[Our Card Rate],[Remarks],[Retained],'" & Replace(filename, "'", "''") & "' As Filename ,'" & Replace(CycleId, "'", "''") & "' as Cycleid,'" & Replace(BSDT, "'", "''") & "' as BusnDt, '" & Replace(valuedt, "'", "''") & "' as Valuedt,'N' as Approve,'" & Replace(USRID, "'", "''") & "' as CrtdBy,'" & Replace(DTID, "'", "''") & "' as CrtdDt   FROM [Sheet1$]  where [Branch Name]<>Null OR[Account ID]<>Null OR[Outstanding]<>Null OR[Borrower Name]<>Null OR[Borrower Mobile No]<>Null OR[Present ROI]<>Null OR[Bank name and ROI]<>Null OR[Our Card Rate]<>Null OR[Remarks]<>Null OR[Retained]<>Null"
+                    Dim str As String = "SELECT [Branch Name],[Account ID],[Outstanding],[Borrower Name],[Borrower Mobile No],[Present ROI],[Bank name and ROI],[Our Card Rate],[Remarks],[Retained],'" & Replace(filename, "'", "''") & "' As Filename ,'" & Replace(CycleId, "'", "''") & "' as Cycleid,'" & Replace(BSDT, "'", "''") & "' as BusnDt, '" & Replace(valuedt, "'", "''") & "' as Valuedt,'N' as Approve,'" & Replace(USRID, "'", "''") & "' as CrtdBy,'" & Replace(DTID, "'", "''") & "' as CrtdDt   FROM [Sheet1$]  where [Branch Name] Is Not Null OR[Account ID] Is Not Null OR[Outstanding] Is Not Null OR[Borrower Name] Is Not Null OR[Borrower Mobile No] Is Not Null OR[Present ROI] Is Not Null OR[Bank name and ROI] Is Not Null OR[Our Card Rate] Is Not Null OR[Remarks] Is Not Null OR[Retained] Is Not Null"
                     cmd = New OleDbCommand(str, conStr)
                     Using dr As System.Data.Common.DbDataReader = cmd.ExecuteReader()
 
@@ -130,7 +130,9 @@ Namespace DAL_SysAdmin
                             bulkCopy.ColumnMappings.Add("Remarks", "Remarks")
                             bulkCopy.ColumnMappings.Add("Retained", "Retained")
                             bulkCopy.ColumnMappings.Add("Filename", "FName")
+                            bulkCopy.ColumnMappings.Add("Cycleid", "Cycleid")
                             bulkCopy.ColumnMappings.Add("BusnDt", "BusnDt")
+                            bulkCopy.ColumnMappings.Add("Valuedt", "Valuedt")
                             bulkCopy.ColumnMappings.Add("Approve", "Approve")
                             ' The same Approve source feeds a second destination, so Rejected also
                             ' starts as 'N'.
@@ -139,19 +141,17 @@ Namespace DAL_SysAdmin
                             bulkCopy.ColumnMappings.Add("CrtdDt", "CrtdDt")
 
                             bulkCopy.DestinationTableName = "lon_tTakeOverBulk"
-                            ' A bulk copy failure is shown and swallowed here, so it never reaches
-                            ' the outer Catch.
+                            ' A bulk copy failure is rethrown here and again by the outer Catch.
                             Try
 
                                 bulkCopy.WriteToServer(dr)
                                 dr.Close()
                                 p_Result = -1
                             Catch ex As Exception
-                                MsgBox(ex.ToString)
+                                Throw
                             End Try
                         End Using
                     End Using
-                    conStr.Close()
 
                     ' In this class p_Result is only ever set to -1, after WriteToServer returns.
                     If p_Result >= 1 Or p_Result = -1 Then
@@ -174,6 +174,7 @@ Namespace DAL_SysAdmin
             Catch
                 Throw
             Finally
+                conStr.Close()
             End Try
 
         End Function
