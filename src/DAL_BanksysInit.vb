@@ -85,6 +85,7 @@ Public Class DAL_BanksysInit
         ' first table is empty. With no tables the function ends without Return and gives Nothing.
         ' strBussDtVal is not passed on.
         Try
+            ReDim StrRet(2)
             DSObj = New DataSet
             colParam = New Collection
 

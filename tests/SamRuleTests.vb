@@ -23,7 +23,7 @@ Public Class SamRuleTests
     End Function
 
     ' J11: the swaps that keep the true flags give a Value/Name row for each; no rows give an empty
-    ' table; a flag that is no Boolean is swallowed and gives Nothing.
+    ' table; a flag that is no Boolean throws.
     <Fact>
     Public Sub Swapping_KeepsTheTrueFlags()
         Dim common As New ClsCommon, menu As New ClsDAL_MenuMaster, user As New ClsDAL_UserPrivilages, role As New ClsDAL_RolePrivilages
@@ -36,12 +36,12 @@ Public Class SamRuleTests
             Assert.Empty(swap(dsNone).Tables("Table").Rows)
             Dim dsBad As DataSet = Flags()
             dsBad.Tables(0).Rows(0)("Modify") = "abc"
-            Assert.Null(swap(dsBad))
+            Assert.Throws(Of InvalidCastException)(Function() swap(dsBad))
         Next
     End Sub
 
     ' J11: the menu master's others-swaps keep the false flags; without the row-count check an empty
-    ' table gives Nothing. ClsCommon's menu swap keeps every column, and gives Nothing for no rows.
+    ' table throws. ClsCommon's menu swap keeps every column, and throws for no rows.
     <Fact>
     Public Sub OthersSwapping_KeepsTheFalseFlagsOrAll()
         Dim menu As New ClsDAL_MenuMaster, common As New ClsCommon
@@ -50,9 +50,9 @@ Public Class SamRuleTests
         Assert.Equal({"0:Modify"}, Pairs(menu.DataOthersSwapping(Flags())))
         Assert.Empty(menu.DataOthersSwapping(dsNone).Tables("Table").Rows)
         Assert.Equal({"0:Modify"}, Pairs(menu.DataMenuOthersSwapping(Flags())))
-        Assert.Null(menu.DataMenuOthersSwapping(dsNone))
+        Assert.Throws(Of IndexOutOfRangeException)(Function() menu.DataMenuOthersSwapping(dsNone))
         Assert.Equal({"1:New", "0:Modify", "1:View"}, Pairs(common.DataMenuOthersSwapping(Flags())))
-        Assert.Null(common.DataMenuOthersSwapping(dsNone))
+        Assert.Throws(Of IndexOutOfRangeException)(Function() common.DataMenuOthersSwapping(dsNone))
     End Sub
 
     ' J11, and back: the Value/Name rows set their flags to "1" among the fifteen, the rest "0"; a

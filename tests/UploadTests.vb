@@ -58,12 +58,12 @@ Public Class UploadTests
     End Sub
 
     ' The query also gives the posting values as literals under the sheet's own column names; the
-    ' copy takes the sheet's, which come first. The cycle literal keeps its trailing space.
+    ' copy takes the sheet's, which come first.
     <Fact>
     Public Sub J19_BranchPosting()
         Dim f As String = Tag("J19")
         Dim ret() As String = ThenFails(New DAL_BranchPosting(), Function(u) u.FnInsertData(Req, Book("RODebitGL|ROCreditGL|BrID|BrDebitGL|BrCreditGL|Amount|busnsdt|AcctID|Remarks|Status"), "0", "C19", Dt, f, "RD", "RC", "B19", "BD", "BC", "100", "2024-05-02", "A19", "R19"))
-        Check(ret, "lon_tecsdata", "filename", f, "status|cycleid|valuedt|ecsrundt|duedt|micr|tpslid", "Status#|C19 |" & Dt & "|" & Dt & "|" & Dt & "|1|1")
+        Check(ret, "lon_tecsdata", "filename", f, "status|cycleid|valuedt|ecsrundt|duedt|micr|tpslid", "Status#|C19|" & Dt & "|" & Dt & "|" & Dt & "|1|1")
     End Sub
 
     ' The row filled only in columns outside the WHERE is not copied.

@@ -50,8 +50,9 @@ Public Class DAL_BranchPosting : Inherits MarshalByRefObject
     End Function
     ''' <summary>
     ''' Returns a three-element array of which only element 0 is set: "-1" after the bulk copy
-    ''' completes; a failed copy throws. StrLclRet is a field, so every call on this instance returns the
-    ''' same array. Each parameter after filename is written into every row as a constant column.
+    ''' completes; a failed copy throws. StrLclRet is a field, so every call on this instance
+    ''' returns the same array. Each parameter after filename is written into every row as a
+    ''' constant column.
     ''' </summary>
     Public Function FnInsertData(ByVal strXml As String, _
                  ByVal filepath As String, ByVal flag As String, _
@@ -130,7 +131,7 @@ Public Class DAL_BranchPosting : Inherits MarshalByRefObject
                           "'" & Replace(busnsdt, "'", "''") & "'as busnsdt," & _
                           "'" & Replace(AcctID, "'", "''") & "'as AcctID," & _
                           "'" & Replace(Remarks, "'", "''") & "'as Remarks," & _
-                          "'" & Replace(CycleId, "'", "''") & " ' as CycleId," & _
+                          "'" & Replace(CycleId, "'", "''") & "' as CycleId," & _
                           "'" & Replace(valuedt, "'", "''") & "' as ValueDt, " & _
                           "'" & Replace(valuedt, "'", "''") & "' as EcsRunDt," & _
                           "'" & Replace(valuedt, "'", "''") & "' as DueDt," & _

@@ -118,8 +118,8 @@ Public Class ClsCommon
             If DS.Tables(0).Rows.Count > 0 Then
                 For i = 0 To DS.Tables(0).Columns.Count - 1
                     ' The cell is converted to Boolean implicitly, so a nonzero number or "True"
-                    ' passes. DBNull or text such as "abc" throws InvalidCastException. The empty
-                    ' Catch swallows that, and the function then returns Nothing.
+                    ' passes. DBNull or text such as "abc" throws InvalidCastException, which the
+                    ' Catch passes on to the caller.
                     If DS.Tables(0).Rows(0).Item(i) Then
                         R = DSNew.Tables(0).NewRow
                         DSNew.Tables(0).Rows.Add(R)
@@ -136,12 +136,13 @@ Public Class ClsCommon
             Return DSNew
 
         Catch ex As Exception
+            Throw
         End Try
     End Function
 
     ''' <summary>
-    ''' Same flag filter and output layout as DataSwapping. A Nothing DS, or one with no tables, is
-    ''' also swallowed and returns Nothing.
+    ''' Same flag filter and output layout as DataSwapping. A Nothing DS, or one with no tables, also
+    ''' throws to the caller.
     ''' </summary>
     Public Function DataOthersSwapping(ByVal DS As DataSet) As DataSet
         Try
@@ -181,12 +182,13 @@ Public Class ClsCommon
             Return DSNew
 
         Catch ex As Exception
+            Throw
         End Try
     End Function
 
     ''' <summary>
     ''' Copies every column of the first row, with no flag test. Example: three columns give three
-    ''' rows. An empty table makes Rows(0) throw, and the empty Catch returns Nothing.
+    ''' rows. An empty table makes Rows(0) throw, and the Catch passes that on.
     ''' </summary>
     Public Function DataMenuOthersSwapping(ByVal DS As DataSet) As DataSet
         Try
@@ -222,6 +224,7 @@ Public Class ClsCommon
             Return DSNew
 
         Catch ex As Exception
+            Throw
         End Try
     End Function
 End Class

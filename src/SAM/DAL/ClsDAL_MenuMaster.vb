@@ -242,7 +242,7 @@ Public Class ClsDAL_MenuMaster
             ''the up part for the rowcount of the result dataset
             Return dsTemp
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -279,7 +279,7 @@ Public Class ClsDAL_MenuMaster
             ''the up part for the rowcount of the result dataset
             Return dsTemp
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -314,7 +314,7 @@ Public Class ClsDAL_MenuMaster
             ''the up part for the rowcount of the result dataset
             Return dsTemp
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     ''' <summary>

@@ -22,7 +22,7 @@ Public Class ClsDAL_RolePrivilages
     ''' <summary>
     ''' Turns the first row of DS.Tables(0) into Value/Name rows, one for each column whose cell
     ''' reads as True. For example, a row with Add = 1 and Edit = 0 yields one output row, for Add.
-    ''' Any exception is caught, and the function then returns Nothing.
+    ''' Any exception is passed on to the caller.
     ''' </summary>
     Public Function DataSwapping(ByVal DS As DataSet) As DataSet
         Try
@@ -50,7 +50,7 @@ Public Class ClsDAL_RolePrivilages
 
                     ' The cell is converted to Boolean. True or a non-zero number passes, and
                     ' False or 0 is skipped. DBNull or text such as "Y" raises an error that the
-                    ' Catch below takes.
+                    ' Catch below passes on.
                     If DS.Tables(0).Rows(0)(intCol) Then
                         dr = dsTmp.Tables(0).NewRow
                         dsTmp.Tables(0).Rows.Add(dr)
@@ -62,7 +62,7 @@ Public Class ClsDAL_RolePrivilages
             End If
             Return dsTmp
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 

@@ -65,6 +65,7 @@ Public Class DAL_UserRoleChng
     ''' </summary>
     Public Function Fn_SearchUser(ByVal struniqueid As String, ByVal strBrID As String) As String()
         Try
+            ReDim StrRet(2)
             DSObj = New DataSet
             colParam = New Collection
             ' The branch ID is the single positional parameter to SAM_sValidRole.

@@ -51,6 +51,7 @@ Public Class clsDAL_BranchEntity
     Public Function Fn_sSelBrName(ByVal struniqueid As String, ByVal strBrID As String) As String()
         'Get the values from DB to Dataset(in XML format)
         Try
+            ReDim StrRet(2)
             DSObj = New DataSet
             colParam = New Collection
 
@@ -64,8 +65,6 @@ Public Class clsDAL_BranchEntity
                     StrRet(1) = objtdll.FnDSToXML(DSObj)
                     Return StrRet
                 Else
-                    ' StrRet is a field, so element 1 keeps any XML from an earlier call on this
-                    ' instance.
                     StrRet(0) = "0"
                     Return StrRet
                 End If

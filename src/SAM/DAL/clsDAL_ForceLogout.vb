@@ -69,8 +69,7 @@ Public Class clsDAL_ForceLogout
     Dim colnEntVar() As Collection
     Dim colparamname As Collection
     ''' <summary>
-    ''' StrLclRet is an instance field, so FnIsValidUser hands back the same array object on every
-    ''' call. A "0" result leaves slot 1 holding whatever an earlier "-1" call put there.
+    ''' StrLclRet is an instance field; FnIsValidUser gives it a new array on every call.
     ''' </summary>
     Dim StrLclRet(2) As String
     Dim strerrmsg As String
@@ -100,6 +99,7 @@ Public Class clsDAL_ForceLogout
     ''' </summary>
     Public Function FnIsValidUser(ByVal struniqueid As String, ByVal StrUserId As String) As String()
         Try
+            ReDim StrLclRet(2)
             DSObj = New DataSet
             colparamname = New Collection
             colparamname.Add("@p_UsrId")

@@ -146,6 +146,7 @@ Public Class clsDAL_ScreenMaster
     ''' <remarks></remarks>
     Public Function Fn_schkAsset(ByVal struniqueid As String, ByVal strBrID As String) As String()
         Try
+            ReDim StrRet(2)
             DSobj = New DataSet
             colParam = New Collection
             colParam.Add(strBrID)
@@ -158,8 +159,6 @@ Public Class clsDAL_ScreenMaster
                     StrRet(1) = ObjTTdll.FnDSToXML(DSobj)
                     Return StrRet
                 Else
-                    ' StrRet is a field, so on this path StrRet(1) still holds XML from an earlier
-                    ' call on the same instance.
                     StrRet(0) = "-1"
                     Return StrRet
                 End If

@@ -61,6 +61,7 @@ Public Class clsDAL_UserAdministration
     ''' </summary>
     Public Function Fn_SearchUser(ByVal struniqueid As String, ByVal strBrID As String) As String()
         Try
+            ReDim StrRet(2)
             DSObj = New DataSet
             colParam = New Collection
             colParam.Add(strBrID)
@@ -71,8 +72,6 @@ Public Class clsDAL_UserAdministration
                     StrRet(1) = objtdll.FnDSToXML(DSObj)
                     Return StrRet
                 End If
-                ' StrRet is a class field and element 1 is not cleared, so after a "-1" result it
-                ' still holds XML from an earlier call on this instance.
                 StrRet(0) = "-1"
                 Return StrRet
             End If

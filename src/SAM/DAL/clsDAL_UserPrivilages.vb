@@ -146,8 +146,7 @@ Public Class ClsDAL_UserPrivilages
     ''' <summary>
     ''' Turns the first row of the first table into Value/Name rows, one for each column whose value
     ''' converts to True. A column holding "1" is kept and one holding "0" is skipped. Any
-    ''' exception, such as a DBNull that cannot convert, is caught, and the function then returns
-    ''' Nothing.
+    ''' exception, such as a DBNull that cannot convert, is passed on to the caller.
     ''' </summary>
     Public Function DataOthersSwapping(ByVal DS As DataSet) As DataSet
         '' This function converts column values to row values
@@ -193,7 +192,7 @@ Public Class ClsDAL_UserPrivilages
             Return DsStream
 
         Catch EX As Exception
-
+            Throw
         End Try
     End Function
 
@@ -242,7 +241,7 @@ Public Class ClsDAL_UserPrivilages
             Return DsStream
 
         Catch EX As Exception
-
+            Throw
         End Try
     End Function
 
