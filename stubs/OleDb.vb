@@ -1,8 +1,9 @@
 ' Stand-in for the Jet 4.0 / ACE 12.0 Excel provider behind System.Data.OleDb, which is Windows-only.
 ' It loads the workbook with NPOI (.xls for Excel 8.0, .xlsx for Excel 12.0) and evaluates the query
 ' forms that the upload classes give: a select list of *, [Name] or Name, 'literal' As Alias and
-' ? As Alias; FROM [SheetName$]; WHERE terms joined by OR, read as Jet/ACE reads them: [Col] Is Not Null
-' is true where the cell is not empty, and a comparison with Null ([Col]<>Null) is never true.
+' ? As Alias; FROM [SheetName$]; WHERE terms joined by OR, read as Jet/ACE reads them:
+' [Col] Is Not Null is true where the cell is not empty, and a comparison with Null ([Col]<>Null) is
+' never true.
 Imports System.Collections
 Imports System.Data.Common
 Imports System.IO
