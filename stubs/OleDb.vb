@@ -156,14 +156,12 @@ Namespace System.Data.OleDb
             ' WHERE: a row is kept where any Is Not Null term's cell is not empty; a comparison with
             ' Null is never true.
             Dim lstWhere As New List(Of DataColumn)
-            Dim blnWhere As Boolean = False
             If m.Groups("where").Success Then
                 Dim strRest As String = TermForm.Replace(m.Groups("where").Value, "")
                 If Not Regex.IsMatch(strRest, "^(\s*OR\s*)*$", RegexOptions.IgnoreCase) Then Throw New NotSupportedException("Condition not supported: " & m.Groups("where").Value)
                 For Each t As Match In TermForm.Matches(m.Groups("where").Value)
                     If Not src.Columns.Contains(t.Groups("col").Value) Then Throw New InvalidOperationException("No value given for one or more required parameters.")
                     If t.Groups("isnot").Success Then lstWhere.Add(src.Columns(t.Groups("col").Value))
-                    blnWhere = True
                 Next
             End If
 
@@ -206,7 +204,7 @@ Namespace System.Data.OleDb
             Next
 
             For Each dr As DataRow In src.Rows
-                If blnWhere AndAlso lstWhere.All(Function(dc) IsDBNull(dr(dc))) Then Continue For
+                If m.Groups("where").Success AndAlso lstWhere.All(Function(dc) IsDBNull(dr(dc))) Then Continue For
                 result.Rows.Add(lstSources.Select(Function(s) If(TypeOf s Is DataColumn, dr(CType(s, DataColumn)), s)).ToArray())
             Next
             Return New OleDbDataReader(result.CreateDataReader())
