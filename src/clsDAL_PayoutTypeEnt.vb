@@ -264,7 +264,6 @@ Partial Public Class clsDAL_PayoutTypeEnt
     ''' not "Y" and P019 when no row comes back.
     ''' </summary>
     Public Function FnGetView(ByVal strUniqId As String, ByVal strMainval As String, ByRef ds As DataSet) As String()
-        Dim strTmpCols As String
         Dim dtCtrlDef As New DataTable
         Dim ds1 As New DataSet
         Dim ds2 As New DataSet

@@ -59,18 +59,11 @@ Public Class DAL_BRSUpload : Inherits MarshalByRefObject
         Dim Con As New OleDb.OleDbConnection
         Try
 
-            Dim ParamCol As Collection
-            Dim ColName As Collection
-
             ' With no file path nothing is parsed, opened or copied, and "0" is returned.
             If filepath <> "" Then
-                ParamCol = New Collection
 
                 Dim strexpnc As String
                 Dim cmd As OleDb.OleDbCommand
-                Dim dsTmp As DataSet
-                ColName = New Collection
-                dsTmp = New DataSet
                 ' Coln must be filled here before the user, menu and date-time values are read
                 ' from it.
                 objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg, "")

@@ -71,18 +71,11 @@ Public Class DAL_BranchPosting : Inherits MarshalByRefObject
         Dim Con As New OleDb.OleDbConnection
         Try
 
-            Dim ParamCol As Collection
-            Dim ColName As Collection
-
             ' With no file path nothing is parsed, opened or copied, and "0" is returned.
             If filepath <> "" Then
-                ParamCol = New Collection
 
                 Dim strexpnc As String
                 Dim cmd As OleDb.OleDbCommand
-                Dim dsTmp As DataSet
-                ColName = New Collection
-                dsTmp = New DataSet
                 ' Fills Coln and DS from the request XML. The user, menu and date-time lookups
                 ' below read from Coln, so this must run first.
                 objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg, "")

@@ -73,9 +73,6 @@ Public Class DAL_CoroacctUp
         Dim cn As New System.Data.OleDb.OleDbConnection
         Try
             If filepath <> "" Then
-                Dim StrBrid As New Collection
-                Dim sttime As New Collection
-                Dim DsTemp As New DataSet
                 objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg, "")
                 strXml = objXMLMsg.FuncSetXMLString(Coln, DS, strerrmsg)
                 Dim User As String

@@ -68,9 +68,6 @@ Public Class DAL_ECSUpload
         Dim cn As New System.Data.OleDb.OleDbConnection
         Try
             If filepath <> "" Then
-                Dim StrTime As New Collection
-                Dim sttime As New Collection
-                Dim DsTemp As New DataSet
                 objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg, "")
                 strXml = objXMLMsg.FuncSetXMLString(Coln, DS, strerrmsg)
                 Dim User As String

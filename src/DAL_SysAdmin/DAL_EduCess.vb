@@ -84,7 +84,6 @@ Namespace DAL_SysAdmin
             Try
 
 
-                Dim CustCodeIDColln, ValCustCodeIDColln As Collection
                 Dim strSrcSql As String
                 Dim MyCommand As OleDbCommand
                 Dim UsrId As String
@@ -95,9 +94,6 @@ Namespace DAL_SysAdmin
                 Dim ConString As String
 
                 If filepath <> "" Then
-                    CustCodeIDColln = New Collection
-                    ValCustCodeIDColln = New Collection
-                    Dim ds1 As New DataSet
 
                     ' Parses the request XML into Coln and DS. The user, menu, time and business
                     ' date below are all read from Coln, so this call must come first.

@@ -81,7 +81,6 @@ Namespace DAL_SysAdmin
             Dim MyConnection As OleDbConnection = New OleDbConnection
             Try
 
-                Dim CustCodeIDColln, ValCustCodeIDColln As Collection
                 Dim strSrcSql As String
                 Dim MyCommand As OleDbCommand
                 Dim UsrId As String
@@ -93,9 +92,6 @@ Namespace DAL_SysAdmin
 
 
                 If filepath <> "" Then
-                    CustCodeIDColln = New Collection
-                    ValCustCodeIDColln = New Collection
-                    Dim ds1 As New DataSet
 
                     ' Coln must be filled here before the user, menu and time values can be read
                     ' from it.

@@ -55,10 +55,6 @@ Public Class DAL_FutureMarkingUpld
     Public Function FnInsertData_new(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String, ByVal BankCode As String, ByVal RefBank As String) As String()
         Dim cnn As New System.Data.OleDb.OleDbConnection
         Try
-            Dim sqlcol As Collection
-            Dim tblcol As Collection
-            Dim dataread As Data.DataSet
-            Dim dataread1 As Data.DataSet
             Dim strUsrId As String
             Dim strMnuId As String
             Dim strDate As String
@@ -68,9 +64,6 @@ Public Class DAL_FutureMarkingUpld
 
 
             If filepath <> "" Then
-                sqlcol = New Collection
-                tblcol = New Collection
-                dataread = New DataSet
 
                 ' Coln and DS are filled from strXml here, and the user, menu and time values
                 ' below are read from Coln.
@@ -181,10 +174,6 @@ Public Class DAL_FutureMarkingUpld
     Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
         Dim cnn As New System.Data.OleDb.OleDbConnection
         Try
-            Dim sqlcol As Collection
-            Dim tblcol As Collection
-            Dim dataread As Data.DataSet
-            Dim dataread1 As Data.DataSet
             Dim strUsrId As String
             Dim strMnuId As String
             Dim strDate As String
@@ -194,9 +183,6 @@ Public Class DAL_FutureMarkingUpld
 
 
             If filepath <> "" Then
-                sqlcol = New Collection
-                tblcol = New Collection
-                dataread = New DataSet
 
                 objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg)
                 strXml = objXMLMsg.FuncSetXMLString(Coln, DS, strerrmsg)

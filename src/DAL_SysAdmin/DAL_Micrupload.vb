@@ -68,10 +68,7 @@ Public Class DAL_Micrupload
             ' In Visual Basic a Nothing path compares equal to "", so it also takes the else
             ' branch and returns "0" without opening any file.
             If filepath <> "" Then                  '''CHECK FILE PATH
-                Dim Brnxls As New Collection
-                Dim HOxls As New Collection
 
-                Dim ds1 As New DataSet
                 Dim Sqlquery As String
                 Dim odbcommand As OleDbCommand
                 ' Coln is passed to FuncGetXMLString before FnRtnEntColValue reads the event

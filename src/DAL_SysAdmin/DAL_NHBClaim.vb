@@ -54,15 +54,12 @@ Public Class DAL_NHBClaim
         Dim cnOLEDB As New System.Data.OleDb.OleDbConnection
         Try
             If filepath <> "" Then
-                Dim ColAcctID, ColChequeNo As New Collection
                 Dim ExLQuery, UsrId, MnuId, DateTime, UserTxnIDKey As String
                 Dim ExLCmd As OleDbCommand
-                Dim ExLdt As DataSet
                 Dim dataread As System.Data.Common.DbDataReader
                 Dim ConString As String
                 Dim ex As Exception
                 Dim objCmn As WELNONOGEN.clsWELNONOGEN
-                ExLdt = New DataSet
                 objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg, "")
                 strXml = objXMLMsg.FuncSetXMLString(Coln, DS, strerrmsg)
                 objCmn = objBnkSysGen

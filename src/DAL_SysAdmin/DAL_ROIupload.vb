@@ -67,11 +67,8 @@ Public Class DAL_ROIUpload
 
             If filepath <> "" Then
 
-                Dim ColParam As New Collection
-                Dim ColParamName As New Collection
                 Dim SQL As String
                 Dim MyCmd As OleDbCommand
-                Dim MyDs As New DataSet
                 Dim CBD As String
                 Dim CMID As String
                 Dim CUID As String

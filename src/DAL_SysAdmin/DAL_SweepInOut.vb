@@ -68,11 +68,8 @@ Namespace DAL_SysAdmin
 
                 Dim cmd As OleDbCommand
                 If filepath <> "" Then
-                    Dim colName As New Collection
-                    Dim colvalue As New Collection
                     Dim USRID, MNUID, DTID, BSDT, KEY As String
 
-                    Dim ds1 As New DataSet
                     ' Parsing fills Coln, which FnRtnEntColValue reads below.
                     objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg, "")
                     strXml = objXMLMsg.FuncSetXMLString(Coln, DS, strerrmsg)

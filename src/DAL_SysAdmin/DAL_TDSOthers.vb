@@ -85,9 +85,6 @@ Namespace DAL_SysAdmin
             Dim objConnection As New OleDb.OleDbConnection
             Try
                 If (filepath <> "") Then
-                    Dim colData As New Collection
-                    Dim Coln1 As New Collection
-                    Dim dsLocal As New DataSet
                     ' Parses strXml into Coln and DS, then rebuilds strXml from them; Coln must be
                     ' filled before the entity values below are read.
                     objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg, "")

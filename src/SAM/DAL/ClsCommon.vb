@@ -96,7 +96,6 @@ Public Class ClsCommon
             Dim Cols As DataColumnCollection
             Dim i As Integer
             Dim j As Integer
-            Dim Type_Sample As Type
 
             'creating a New DataSet
             DSNew = New DataSet
@@ -150,7 +149,6 @@ Public Class ClsCommon
             Dim Cols As DataColumnCollection
             Dim i As Integer
             Dim j As Integer
-            Dim Type_Sample As Type
 
             'creating a New DataSet
             DSNew = New DataSet
@@ -196,7 +194,6 @@ Public Class ClsCommon
             Dim Cols As DataColumnCollection
             Dim i As Integer
             Dim j As Integer
-            Dim Type_Sample As Type
 
             'creating a New DataSet
             DSNew = New DataSet

@@ -103,9 +103,7 @@ Public Class ClsDAL_MenuMaster
     ''' </summary>
     Public Function BuildOperationDataset()
         Dim dsTemp As DataSet
-        Dim dtColumn As System.Type
         Dim drRow As DataRow
-        Dim i As Integer
         Try
             dsTemp = New DataSet
             dsTemp.DataSetName = "MenuOperations"
@@ -212,7 +210,6 @@ Public Class ClsDAL_MenuMaster
         Dim dsTemp As DataSet
         Dim intColCount As Integer
         Dim intDRowCount As Integer
-        Dim dtColumn As System.Type
         Dim drRow As DataRow
         Try
             dsTemp = New DataSet
@@ -253,7 +250,6 @@ Public Class ClsDAL_MenuMaster
         Dim dsTemp As DataSet
         Dim intColCount As Integer
         Dim intDRowCount As Integer
-        Dim dtColumn As System.Type
         Dim drRow As DataRow
         Try
             dsTemp = New DataSet
@@ -290,7 +286,6 @@ Public Class ClsDAL_MenuMaster
         Dim dsTemp As DataSet
         Dim intColCount As Integer
         Dim intDRowCount As Integer
-        Dim dtColumn As System.Type
         Dim drRow As DataRow
         Try
             dsTemp = New DataSet

@@ -61,9 +61,7 @@ Namespace SAM.DAL
         ''' </summary>
         Public Function FnDelete(ByVal UniqueID As String, ByVal KeyFieldValue1 As String) As String()
             Try
-                Dim objxml As New clsXMLMessage
                 Dim ds As New DataSet
-                Dim objttdev As New StrManip
                 ' Dim strRet(2) gives three slots, 0 to 2, because Visual Basic array bounds are
                 ' inclusive.
                 Dim strRet(2) As String

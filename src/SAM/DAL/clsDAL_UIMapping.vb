@@ -130,7 +130,6 @@ Public Class clsDAL_UIMapping
     Private Function FnGetAutoNum(ByVal strUnqID As String, ByVal strPurpose As String, ByVal strBrID As String)
         Try
             Dim DSTREAM As New DataSet
-            Dim DSRet As New DataSet
             Dim lclvar As String
 
             With objseq
