@@ -59,14 +59,11 @@ Public Class DAL_NHBClaim
                 Dim dataread As System.Data.Common.DbDataReader
                 Dim ConString As String
                 Dim ex As Exception
-                Dim objCmn As WELNONOGEN.clsWELNONOGEN
                 objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg, "")
                 strXml = objXMLMsg.FuncSetXMLString(Coln, DS, strerrmsg)
-                objCmn = objBnkSysGen
-                UsrId = objCmn.FnRtnEntColValue(Coln, "evUsrId")
-                MnuId = objCmn.FnRtnEntColValue(Coln, "evMnuId")
-                DateTime = objCmn.FnRtnEntColValue(Coln, "evDateTime")
-                objCmn = Nothing
+                UsrId = objBnkSysGen.FnRtnEntColValue(Coln, "evUsrId")
+                MnuId = objBnkSysGen.FnRtnEntColValue(Coln, "evMnuId")
+                DateTime = objBnkSysGen.FnRtnEntColValue(Coln, "evDateTime")
                 ' For example, user "U1", menu "M5" and time "10:00" give "U1M510:00".
                 UserTxnIDKey = UsrId & MnuId & DateTime
                 strConn = objBConfg.GetCnStr
@@ -118,14 +115,14 @@ Public Class DAL_NHBClaim
                 ' p_Result is set to -1 only after WriteToServer returns. The caller then gets
                 ' "-1", and "0" otherwise.
                 If p_Result >= 1 Or p_Result = -1 Then
-                    StrLclRet(0) = -1
+                    StrLclRet(0) = "-1"
                 Else
-                    StrLclRet(0) = 0
+                    StrLclRet(0) = "0"
                     intResult = 0
                 End If
                 Return StrLclRet
             End If
-            StrLclRet(0) = 0
+            StrLclRet(0) = "0"
             Return StrLclRet
         Catch
             Throw

@@ -56,7 +56,7 @@ Public Class clsDAL_BranchEntity
             colParam = New Collection
 
             ' The branch ID is the only parameter passed to SAM_sCOMValidBranch.
-            colParam.Add(strBrID, Nothing, Nothing, Nothing)
+            colParam.Add(strBrID)
             DSObj = objtxn.FuncSPRtnDS(struniqueid, "SAM_sCOMValidBranch", colParam)
 
             If DSObj.Tables.Count <> 0 Then

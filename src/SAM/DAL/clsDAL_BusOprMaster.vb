@@ -61,7 +61,6 @@ Namespace SAM.DAL
         ''' </summary>
         Public Function FnDelete(ByVal UniqueID As String, ByVal KeyFieldValue1 As String) As String()
             Try
-                Dim ds As New DataSet
                 ' Dim strRet(2) gives three slots, 0 to 2, because Visual Basic array bounds are
                 ' inclusive.
                 Dim strRet(2) As String
@@ -70,7 +69,7 @@ Namespace SAM.DAL
                 Dim colparamname As New Collection
                 colparamname.Add("@P_OprtnId")
                 colParam.Add(KeyFieldValue1)
-                ds = objCon.FuncSPRtnDS(UniqueID, "SAM_dBusOprMaster", colParam)
+                objCon.FuncSPRtnDS(UniqueID, "SAM_dBusOprMaster", colParam)
 
                 ' Only slot 0 is filled here, so slots 1 and 2 come back as Nothing.
                 strRet(0) = "-1"
