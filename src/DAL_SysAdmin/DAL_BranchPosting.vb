@@ -171,7 +171,6 @@ Public Class DAL_BranchPosting : Inherits MarshalByRefObject
                         End Try
                     End Using
                 End Using
-                ' Closed only after both Using blocks have released the reader and the bulk copy.
                 If p_Result >= 1 Or p_Result = -1 Then
                     StrLclRet(0) = "-1"
                 Else

@@ -50,7 +50,7 @@ Public Class ClsCommon
     End Function
 
     ''' <summary>
-    ''' FunctionGroup extracts records from server
+    ''' FuncGetGroups extracts records from server
     ''' </summary>
     ''' 
     ''' <param name="UniqueId" >Role ID to be selected</param>
