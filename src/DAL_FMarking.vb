@@ -34,12 +34,12 @@ Public Class DAL_FMarking
     ''' </summary>
     Public Function FnViewSelPrdIDDet(ByVal StrErrMsg As String, ByVal StrLang As String) As String()
 
-        Dim objBnkSysGen As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Dim objtdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
         Dim strRetErr(2) As String
         Dim objclsXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
 
         Try
-            StrErrMsg = objclsXMLMsg.FuncAppendMessage(StrErrMsg, "P019", "PROCESS", objBnkSysGen.FNReadResource("P019", StrLang, "MSG"), "")
+            StrErrMsg = objclsXMLMsg.FuncAppendMessage(StrErrMsg, "P019", "PROCESS", objtdll.FNReadResource("P019", StrLang, "MSG"), "")
 
             strRetErr(0) = "0"
             strRetErr(1) = StrErrMsg

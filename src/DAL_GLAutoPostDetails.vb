@@ -148,7 +148,7 @@ Partial Public Class DAL_GLAutoPostDetails
         Dim dsnew As New DataSet
         Dim dsnew1 As New DataSet
         Dim strXmlnew As String
-        Dim str As String
+        Dim strerror As String
 
 
         Try
@@ -172,14 +172,14 @@ Partial Public Class DAL_GLAutoPostDetails
                     ds.Tables("TBLCONTROL").Rows(0).Item("GrdBOAutoPost_GrdXml") = strXmlnew
                     StrLclRet(0) = "-1"
                 Else
-                    str = "V017"
+                    strerror = "V017"
                     StrLclRet(0) = "0"
                 End If
             Else
-                str = "P019"
+                strerror = "P019"
                 StrLclRet(0) = "0"
             End If
-            StrLclRet(1) = str
+            StrLclRet(1) = strerror
             Return StrLclRet
         Catch ex As Exception
 

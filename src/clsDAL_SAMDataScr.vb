@@ -12,7 +12,7 @@ Imports System
 Public Class clsDAL_SAMDataScr
 
     Private ObjTTdll As TTFRW.TTDeveloper.StrManip
-    Private ColParName, ColParVale As Collection
+    Private ColParName, ColParValue As Collection
     Private objTxn As New TTDB.DAComCon
     Private objxml As New TTFRW.TTXMLMessage.clsXMLMessage
     Private objWELNONOGEN As New WELNONO.WELNONOGEN.clsWELNONOGEN

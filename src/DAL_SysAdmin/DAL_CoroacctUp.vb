@@ -83,12 +83,12 @@ Public Class DAL_CoroacctUp
                     MnuId = .FnRtnEntColValue(Coln, "evMnuId")
                     dt = .FnRtnEntColValue(Coln, "evDateTime")
                 End With
-                Dim sttxttime As String
+                Dim StrChnlId As String
                 ' This is plain concatenation; for example, user "U1", menu "M5" and time "T9"
                 ' give "U1M5T9".
-                sttxttime = User + MnuId + dt
+                StrChnlId = User + MnuId + dt
                 strConn = objBConfg.GetCnStr
-                objDATxn.FuncCreateConnection(sttxttime, strConn)
+                objDATxn.FuncCreateConnection(StrChnlId, strConn)
                 ' A flag of "1" opens a .xls workbook through Jet 4.0, and any other value uses
                 ' ACE 12.0 for .xlsx. Both read the first row as column headers, which the names
                 ' in the SELECT depend on.
@@ -103,17 +103,17 @@ Public Class DAL_CoroacctUp
                 ' must stay in marker order: CrtdDt, CrtdBy, filename, Cycleid, AllowRundt,
                 ' Valuedt, Duedt.
                 Dim strsql As String = "SELECT [Brid],[Acctid],[Emi_Deduction_yes],[Proof_Available(Yes Proof Available/Proof will be obtained)],? As CrtdDt ,? As CrtdBy ,? As filename ,? as Cycleid,? as AllowRundt, ? as Valuedt,? as Duedt  FROM [Sheet1$]  where [Brid] Is Not Null OR [Acctid] Is Not Null OR [Emi_Deduction_yes] Is Not Null"
-                Dim oledbconn As New System.Data.OleDb.OleDbCommand(strsql, cn)
+                Dim cmd As New System.Data.OleDb.OleDbCommand(strsql, cn)
                 ' CrtdDt, AllowRundt, Valuedt and Duedt all carry valuedt, and a Nothing argument
                 ' is sent as "".
-                oledbconn.Parameters.AddWithValue("@CrtdDt", If(valuedt, ""))
-                oledbconn.Parameters.AddWithValue("@CrtdBy", If(User, ""))
-                oledbconn.Parameters.AddWithValue("@filename", If(filename, ""))
-                oledbconn.Parameters.AddWithValue("@Cycleid", If(CycleId, ""))
-                oledbconn.Parameters.AddWithValue("@AllowRundt", If(valuedt, ""))
-                oledbconn.Parameters.AddWithValue("@Valuedt", If(valuedt, ""))
-                oledbconn.Parameters.AddWithValue("@Duedt", If(valuedt, ""))
-                Using dr As Common.DbDataReader = oledbconn.ExecuteReader()
+                cmd.Parameters.AddWithValue("@CrtdDt", If(valuedt, ""))
+                cmd.Parameters.AddWithValue("@CrtdBy", If(User, ""))
+                cmd.Parameters.AddWithValue("@filename", If(filename, ""))
+                cmd.Parameters.AddWithValue("@Cycleid", If(CycleId, ""))
+                cmd.Parameters.AddWithValue("@AllowRundt", If(valuedt, ""))
+                cmd.Parameters.AddWithValue("@Valuedt", If(valuedt, ""))
+                cmd.Parameters.AddWithValue("@Duedt", If(valuedt, ""))
+                Using dr As Common.DbDataReader = cmd.ExecuteReader()
                     ' The bulk copy opens its own connection from this string; the connection
                     ' created through objDATxn is not handed to it.
                     Dim strconnstring As String = ObjDb1.FuncGetConnString()
@@ -139,7 +139,7 @@ Public Class DAL_CoroacctUp
                             ' -1 is the success marker tested below. A failed write is rethrown to
                             ' the caller.
                             p_Result = -1
-                        Catch s As Exception
+                        Catch ex As Exception
                             Throw
                         End Try
 

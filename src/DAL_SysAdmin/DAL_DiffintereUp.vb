@@ -80,10 +80,10 @@ Public Class DAL_DiffintereUp
                     MnuId = .FnRtnEntColValue(Coln, "evMnuId")
                     dt = .FnRtnEntColValue(Coln, "evDateTime")
                 End With
-                Dim sttxttime As String
-                sttxttime = User + MnuId + dt
+                Dim StrChnlId As String
+                StrChnlId = User + MnuId + dt
                 strConn = objBConfg.GetCnStr
-                objDATxn.FuncCreateConnection(sttxttime, strConn)
+                objDATxn.FuncCreateConnection(StrChnlId, strConn)
                 ' A flag of "1" selects Jet 4.0 for .xls files, and any other value selects ACE
                 ' 12.0 for .xlsx. The first sheet row must hold the headers Brid, Prdid, Acctid,
                 ' Amount and Txntype.
@@ -97,14 +97,14 @@ Public Class DAL_DiffintereUp
                 ' The "?" markers are bound by position, so the parameters below must keep this
                 ' order: Filename, Cycleid, AllowRundt, Valuedt, Duedt.
                 Dim strsql As String = "SELECT Brid,Prdid,Acctid,Amount,Txntype,? As Filename ,? as Cycleid,? as AllowRundt, ? as Valuedt,? as Duedt  FROM [Sheet1$]  where [Brid] Is Not Null OR  [Prdid] Is Not Null OR [Acctid] Is Not Null"
-                Dim oledbconn As New System.Data.OleDb.OleDbCommand(strsql, cn)
-                oledbconn.Parameters.AddWithValue("@Filename", If(filename, ""))
-                oledbconn.Parameters.AddWithValue("@Cycleid", If(CycleId, ""))
+                Dim cmd As New System.Data.OleDb.OleDbCommand(strsql, cn)
+                cmd.Parameters.AddWithValue("@Filename", If(filename, ""))
+                cmd.Parameters.AddWithValue("@Cycleid", If(CycleId, ""))
                 ' All three date columns receive the same valuedt, and Nothing is sent as "".
-                oledbconn.Parameters.AddWithValue("@AllowRundt", If(valuedt, ""))
-                oledbconn.Parameters.AddWithValue("@Valuedt", If(valuedt, ""))
-                oledbconn.Parameters.AddWithValue("@Duedt", If(valuedt, ""))
-                Using dr As Common.DbDataReader = oledbconn.ExecuteReader()
+                cmd.Parameters.AddWithValue("@AllowRundt", If(valuedt, ""))
+                cmd.Parameters.AddWithValue("@Valuedt", If(valuedt, ""))
+                cmd.Parameters.AddWithValue("@Duedt", If(valuedt, ""))
+                Using dr As Common.DbDataReader = cmd.ExecuteReader()
                     ' SqlBulkCopy opens its own connection from this string, separate from the one
                     ' set up through objDATxn.
                     Dim strconnstring As String = ObjDb1.FuncGetConnString()
@@ -130,7 +130,7 @@ Public Class DAL_DiffintereUp
                             ' Only a completed write sets the -1 success marker; a failure is
                             ' rethrown to the caller.
                             p_Result = -1
-                        Catch s As Exception
+                        Catch ex As Exception
                             Throw
                         End Try
 

@@ -78,10 +78,10 @@ Public Class DAL_ECSUpload
                     MnuId = .FnRtnEntColValue(Coln, "evMnuId")
                     dt = .FnRtnEntColValue(Coln, "evDateTime")
                 End With
-                Dim sttxttime As String
-                sttxttime = User + MnuId + dt
+                Dim StrChnlId As String
+                StrChnlId = User + MnuId + dt
                 strConn = objBConfg.GetCnStr
-                objDATxn.FuncCreateConnection(sttxttime, strConn)
+                objDATxn.FuncCreateConnection(StrChnlId, strConn)
                 ' A flag of "1" opens .xls through Jet 4.0, and anything else opens .xlsx through
                 ' ACE 12.0. The header row must include Amount, Consumercode, Branch, CustomerName
                 ' and Status.
@@ -95,16 +95,16 @@ Public Class DAL_ECSUpload
                 ' SELECT * brings in every sheet column, but with explicit mappings only the
                 ' mapped columns reach the table. Micr and TPSLId are always the literal '1'.
                 Dim strsql As String = "SELECT *,? As FileName ,? as CycleId,? as ValueDt, ? as EcsRunDt,? as DueDt,'1' as Micr,'1' as TPSLId,[Status]   FROM [Sheet1$]  where [Amount] Is Not Null OR  [Consumercode] Is Not Null OR [Branch] Is Not Null OR [CustomerName] Is Not Null or [Status] Is Not Null"
-                Dim oledbconn As New System.Data.OleDb.OleDbCommand(strsql, cn)
+                Dim cmd As New System.Data.OleDb.OleDbCommand(strsql, cn)
                 ' Parameters bind to the "?" markers by position: FileName, CycleId, ValueDt,
                 ' EcsRunDt, DueDt. Reordering these calls shifts values into the wrong columns.
-                oledbconn.Parameters.AddWithValue("@FileName", If(filename, ""))
-                oledbconn.Parameters.AddWithValue("@CycleId", If(CycleId, ""))
+                cmd.Parameters.AddWithValue("@FileName", If(filename, ""))
+                cmd.Parameters.AddWithValue("@CycleId", If(CycleId, ""))
                 ' ValueDt, EcsRunDt and DueDt all receive valuedt, and Nothing is sent as "".
-                oledbconn.Parameters.AddWithValue("@ValueDt", If(valuedt, ""))
-                oledbconn.Parameters.AddWithValue("@EcsRunDt", If(valuedt, ""))
-                oledbconn.Parameters.AddWithValue("@DueDt", If(valuedt, ""))
-                Using dr As Common.DbDataReader = oledbconn.ExecuteReader()
+                cmd.Parameters.AddWithValue("@ValueDt", If(valuedt, ""))
+                cmd.Parameters.AddWithValue("@EcsRunDt", If(valuedt, ""))
+                cmd.Parameters.AddWithValue("@DueDt", If(valuedt, ""))
+                Using dr As Common.DbDataReader = cmd.ExecuteReader()
                     ' The bulk copy uses its own connection from this string, not the one set up
                     ' through objDATxn.
                     Dim strconnstring As String = ObjDb1.FuncGetConnString()
@@ -130,7 +130,7 @@ Public Class DAL_ECSUpload
                             ' -1 is set only after WriteToServer completes; a failure is rethrown
                             ' to the caller.
                             p_Result = -1
-                        Catch s As Exception
+                        Catch ex As Exception
                             Throw
                         End Try
 

@@ -88,7 +88,7 @@ Public Class DAL_FutureMarkingUpld
                 'Modify the query according to the file uploaded
                 query = "SELECT *,'" + Replace(filename, "'", "''") + "' As FileName ,'" + Replace(CycleId, "'", "''") + "' as CycleId,'" + Replace(valuedt, "'", "''") + "' as PrcsDT,[FDRNO],[FolioNo],[DepstartDt],[DepAmt],[MatDt],[MatAmt],[ClosureType],[URN],[DocID],[RequestDate],[PaymentDate],[NetAmt],[PayTo],[PayeeName],[PayeePANNo],[BankAcct],[BankName],[BranchName],[MICR],[IFSC],[SchemeType],[Remarks],[Tat],[ReasonforDelay]   FROM [Sheet1$] " & " where [FDRNO] Is Not Null"
                 command = New OleDb.OleDbCommand(query, cnn)
-                Using dataread4 As DbDataReader = command.ExecuteReader()
+                Using dr As DbDataReader = command.ExecuteReader()
 
 
                     ' Bulk Copy to SQL Server 
@@ -125,8 +125,8 @@ Public Class DAL_FutureMarkingUpld
                         bulkCopy.ColumnMappings.Add("Remarks", "Remarks")
                         bulkCopy.ColumnMappings.Add("Tat", "Tat")
                         bulkCopy.ColumnMappings.Add("ReasonforDelay", "ReasonforDelay")
-                        ' These three aliases from the query land under different names in the
-                        ' table, for example CycleId goes to CYCLID.
+                        ' Of these three aliases from the query, two land under other names in the
+                        ' table: FileName goes to PaymentFileName and CycleId to CYCLID.
                         bulkCopy.ColumnMappings.Add("FileName", "PaymentFileName")
                         bulkCopy.ColumnMappings.Add("PrcsDT", "PrcsDT")
                         bulkCopy.ColumnMappings.Add("CycleId", "CYCLID")
@@ -135,8 +135,8 @@ Public Class DAL_FutureMarkingUpld
                         Try
                             ' p_Result is set to -1 only after a completed copy, and the status
                             ' below is read from it. A failed copy is rethrown to the caller.
-                            bulkCopy.WriteToServer(dataread4)
-                            dataread4.Close()
+                            bulkCopy.WriteToServer(dr)
+                            dr.Close()
                             p_Result = -1
                         Catch ex As Exception
                             Throw
@@ -205,16 +205,15 @@ Public Class DAL_FutureMarkingUpld
                 'Modify the query according to the file uploaded
                 query = "SELECT *,'" + Replace(filename, "'", "''") + "' As FileName ,'" + Replace(CycleId, "'", "''") + "' as CycleId,'" + Replace(valuedt, "'", "''") + "' as PrcsDT,[FDRNO],[FolioNo],[DepstartDt],[DepAmt],[MatDt],[MatAmt],[ClosureType],[URN],[DocID],[RequestDate],[PaymentDate],[NetAmt],[PayTo],[PayeeName],[PayeePANNo],[BankAcct],[BankName],[BranchName],[MICR],[IFSC],[SchemeType],[Remarks],[Tat],[ReasonforDelay]   FROM [Sheet1$] " & " where [FDRNO] Is Not Null"
                 command = New OleDb.OleDbCommand(query, cnn)
-                Using dataread4 As DbDataReader = command.ExecuteReader()
+                Using dr As DbDataReader = command.ExecuteReader()
 
 
                     ' Bulk Copy to SQL Server 
                     Dim constr As String
                     constr = ObjDb1.FuncGetConnString
 
-                    ' Destination names differ from source names only for FileName, PrcsDT's
-                    ' neighbour CycleId, and the mapped FileName column. All other columns keep
-                    ' their names.
+                    ' Destination names differ from source names only for FileName
+                    ' (PaymentFileName) and CycleId (CYCLID). All other columns keep their names.
                     Using bulkCopy As SqlBulkCopy = New SqlBulkCopy(constr)
                         bulkCopy.ColumnMappings.Add("FDRNO", "FDRNO")
                         bulkCopy.ColumnMappings.Add("FolioNo", "FolioNo")
@@ -248,8 +247,8 @@ Public Class DAL_FutureMarkingUpld
                         Try
                             ' p_Result becomes -1 only when the copy completes. An exception is
                             ' rethrown to the caller.
-                            bulkCopy.WriteToServer(dataread4)
-                            dataread4.Close()
+                            bulkCopy.WriteToServer(dr)
+                            dr.Close()
                             p_Result = -1
                         Catch ex As Exception
                             Throw

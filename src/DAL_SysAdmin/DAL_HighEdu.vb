@@ -114,11 +114,11 @@ Public Class DAL_HighEdu
                                 & " where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
                 odbcommand = New OleDbCommand(Sqlquery, conn2)
                 Using dr As DbDataReader = odbcommand.ExecuteReader()
-                    Dim connn As String = ObjDb1.FuncGetConnString()
+                    Dim ConString As String = ObjDb1.FuncGetConnString()
                     ' SqlBulkCopy opens its own connection, separate from the one created under
                     ' TxnId. Two mappings do not follow the header names: BranchName lands in Name
                     ' and GLHeadId lands in Branch.
-                    Using bulkCopy As New SqlBulkCopy(connn)
+                    Using bulkCopy As New SqlBulkCopy(ConString)
                         bulkCopy.ColumnMappings.Add("FileName", "FileName")
                         bulkCopy.ColumnMappings.Add("BusnsDt", "BusnsDt")
                         bulkCopy.ColumnMappings.Add("ValueDt", "ValueDt")

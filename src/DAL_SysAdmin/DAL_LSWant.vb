@@ -123,13 +123,13 @@ Public Class DAL_LSWant
 
                 odbcommand = New OleDbCommand(Sqlquery, conn2)
                 Using dr As DbDataReader = odbcommand.ExecuteReader()
-                    Dim connn As String = ObjDb1.FuncGetConnString()
+                    Dim ConString As String = ObjDb1.FuncGetConnString()
                     ' SqlBulkCopy opens its own connection from this string, separate from the one
                     ' created under TxnId. It writes into a table that must already exist. The
                     ' spreadsheet headers are renamed to the staging names, for example
                     ' Description(As Per Pass Sheet) becomes Narration and Bank account No becomes
                     ' AcctID.
-                    Using bulkCopy As New SqlBulkCopy(connn)
+                    Using bulkCopy As New SqlBulkCopy(ConString)
                         bulkCopy.ColumnMappings.Add("[Branch ID]", "BrID")
                         bulkCopy.ColumnMappings.Add("[Transaction Date]", "TxnDt")
                         bulkCopy.ColumnMappings.Add("[Value Date]", "ValDt")

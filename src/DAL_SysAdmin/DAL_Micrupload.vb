@@ -114,11 +114,11 @@ Public Class DAL_Micrupload
                                 & " OR [BRANCHADDRESS] Is Not Null OR [LOCATION] Is Not Null"
                 odbcommand = New OleDbCommand(Sqlquery, conn2)
                 Using dr As DbDataReader = odbcommand.ExecuteReader()
-                    Dim connn As String = ObjDb1.FuncGetConnString()
+                    Dim ConString As String = ObjDb1.FuncGetConnString()
                     ' SqlBulkCopy opens its own connection from this string, separate from the one
                     ' created under TxnId. It writes into a table that must already exist, and
                     ' every mapped source name must be a column the SELECT returns.
-                    Using bulkCopy As New SqlBulkCopy(connn)
+                    Using bulkCopy As New SqlBulkCopy(ConString)
                         bulkCopy.ColumnMappings.Add("MICR", "MICR")
                         bulkCopy.ColumnMappings.Add("BANKNAME", "BANKNAME")
                         bulkCopy.ColumnMappings.Add("BRANCHADDRESS", "BRANCHADDRESS")

@@ -108,7 +108,7 @@ Public Class DAL_ROIUpload
                     "' as DueDt  FROM [Sheet1$]  where [Name] Is Not Null OR  [LoanAccountno] Is Not Null OR [ExistingRoi] Is Not Null OR [RecommendedRoi] Is Not Null"
 
                 MyCmd = New OleDbCommand(SQL, MyCon)
-                Using put As System.Data.Common.DbDataReader = MyCmd.ExecuteReader
+                Using dr As System.Data.Common.DbDataReader = MyCmd.ExecuteReader
                     Dim ConnString As String
                     ConnString = ObjDb1.FuncGetConnString
                     Using sqlBC As New SqlBulkCopy(ConnString)
@@ -130,8 +130,8 @@ Public Class DAL_ROIUpload
                             ' destination accepts. Otherwise the write fails here and the error
                             ' is rethrown to the caller.
                             Try
-                                .WriteToServer(put)
-                                put.Close()
+                                .WriteToServer(dr)
+                                dr.Close()
                                 p_Result = -1
                             Catch ex As Exception
                                 Throw

@@ -108,7 +108,7 @@ Public Class DAL_RefinUpload
                 SQL = "SELECT *,'" & Replace(filepath, "'", "''") & "' As Filepath  FROM [Sheet1$]  where [Brid] Is Not Null OR  [RefAcctNo] Is Not Null OR [ClaimNo] Is Not Null OR [TxnAmt] Is Not Null or [Busndate] Is Not Null"
 
                 MyCmd = New OleDbCommand(SQL, MyCon)
-                Using put As System.Data.Common.DbDataReader = MyCmd.ExecuteReader
+                Using dr As System.Data.Common.DbDataReader = MyCmd.ExecuteReader
                     Dim ConnString As String
                     ConnString = ObjDb1.FuncGetConnString
                     Using sqlBC As New SqlBulkCopy(ConnString)
@@ -126,8 +126,8 @@ Public Class DAL_RefinUpload
                             .DestinationTableName = "Ref_tRefinBlkUpd"
 
                             Try
-                                .WriteToServer(put)
-                                put.Close()
+                                .WriteToServer(dr)
+                                dr.Close()
                                 p_Result = -1
                             Catch ex As Exception
                                 Throw

@@ -109,7 +109,7 @@ Public Class DAL_ServiceTax
                 SQL = SQL & " from [Sheet1$]  where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
 
                 MyCmd = New OleDbCommand(SQL, MyCon)
-                Using put As System.Data.Common.DbDataReader = MyCmd.ExecuteReader
+                Using dr As System.Data.Common.DbDataReader = MyCmd.ExecuteReader
                     Dim ConnString As String
                     ConnString = ObjDb1.FuncGetConnString
                     Using sqlBC As New SqlBulkCopy(ConnString)
@@ -132,8 +132,8 @@ Public Class DAL_ServiceTax
                             ' An error here is rethrown to the caller, so this call leaves
                             ' p_Result untouched.
                             Try
-                                .WriteToServer(put)
-                                put.Close()
+                                .WriteToServer(dr)
+                                dr.Close()
                                 p_Result = -1
                             Catch ex As Exception
                                 Throw

@@ -61,7 +61,7 @@ Namespace DAL_SysAdmin
         ''' failed copy throws. An empty filepath returns "0" without reading the request or the file.
         ''' </summary>
         Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal filename As String) As String()
-            Dim conStr As OleDbConnection = New OleDbConnection()
+            Dim Con As OleDbConnection = New OleDbConnection()
             Try
 
 
@@ -90,18 +90,18 @@ Namespace DAL_SysAdmin
                     ' for .xlsx. HDR defaults to Yes, so both providers take column names from the
                     ' first row.
                     If flag = "1" Then
-                        conStr = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & filepath & ";Extended Properties=""Excel 8.0;IMEX=2""")
+                        Con = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & filepath & ";Extended Properties=""Excel 8.0;IMEX=2""")
                     Else
-                        conStr = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & filepath & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=2""")
+                        Con = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & filepath & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=2""")
                     End If
 
-                    conStr.Open()
+                    Con.Open()
 
                     ' Quotes are doubled so text values stay inside their SQL literals, e.g.
                     ' O'Neil.xls becomes 'O''Neil.xls'. The business date fills both BusnsDt and
                     ' ValueDt, and every row starts with Status 'N'.
                     Dim str As String = "SELECT '" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(BSDT, "'", "''") & "' as BusnsDt,'" & Replace(BSDT, "'", "''") & "' as  ValueDt,'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$]  where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
-                    cmd = New OleDbCommand(str, conStr)
+                    cmd = New OleDbCommand(str, Con)
                     Using dr As System.Data.Common.DbDataReader = cmd.ExecuteReader()
 
 
@@ -159,7 +159,7 @@ Namespace DAL_SysAdmin
             Catch
                 Throw
             Finally
-                conStr.Close()
+                Con.Close()
             End Try
 
         End Function

@@ -91,21 +91,21 @@ Namespace DAL_SysAdmin
                     strXml = objXMLMsg.FuncSetXMLString(Coln, DS, strerrmsg)
 
                     Dim Userid As String
-                    Dim bussnDt As String
+                    Dim strDateTime As String
                     Dim MnuId As String
                     Dim StrUnqID As String
-                    Dim cycID As String
+                    Dim strBusnsDt As String
                     With objBnkSysGen
                         Userid = .FnRtnEntColValue(Coln, "evUsrId")
                         MnuId = .FnRtnEntColValue(Coln, "evMnuId")
-                        bussnDt = .FnRtnEntColValue(Coln, "evDateTime")
+                        strDateTime = .FnRtnEntColValue(Coln, "evDateTime")
                         ' The EVBUSNSDT value becomes both BusnsDt and ValueDt on every imported
                         ' row.
-                        cycID = .FnRtnEntColValue(Coln, "EVBUSNSDT")
+                        strBusnsDt = .FnRtnEntColValue(Coln, "EVBUSNSDT")
                     End With
                     ' The unique ID is user, menu and date-time joined with no separator, e.g.
                     ' "U1" & "M7" & "20:15" gives "U1M720:15".
-                    StrUnqID = Userid & MnuId & bussnDt
+                    StrUnqID = Userid & MnuId & strDateTime
 
                     strConn = objBConfg.GetCnStr
                     objDATxn.FuncCreateConnection(StrUnqID, strConn)
@@ -119,10 +119,10 @@ Namespace DAL_SysAdmin
                     End If
                     objConnection.Open()
 
-                    ' File name and cycle ID are inlined as SQL literals, so each single quote is
+                    ' File name and business date are inlined as SQL literals, so each single quote is
                     ' doubled to keep the literal closed. The sheet must be named Sheet1 and have
                     ' the six bracketed header names. Every row gets Status 'N'.
-                    Dim myData As String = "SELECT '" + Replace(filename, "'", "''") + "' As FileName ,'" & Replace(cycID, "'", "''") & "' as BusnsDt,'" & Replace(cycID, "'", "''") & "' as  ValueDt,'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$]  where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
+                    Dim myData As String = "SELECT '" + Replace(filename, "'", "''") + "' As FileName ,'" & Replace(strBusnsDt, "'", "''") & "' as BusnsDt,'" & Replace(strBusnsDt, "'", "''") & "' as  ValueDt,'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$]  where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
                     Dim dbCommand As New OleDbCommand(myData, objConnection)
 
                     Using reader As Common.DbDataReader = dbCommand.ExecuteReader

@@ -64,7 +64,7 @@ Namespace DAL_SysAdmin
         ''' Unlike the sweep loader, this method takes the value date as a parameter.
         ''' </summary>
         Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
-            Dim conStr As OleDbConnection = New OleDbConnection()
+            Dim Con As OleDbConnection = New OleDbConnection()
             Try
 
 
@@ -92,19 +92,19 @@ Namespace DAL_SysAdmin
                     ' for .xlsx. HDR defaults to Yes, so both providers take column names from the
                     ' first row.
                     If flag = "1" Then
-                        conStr = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & filepath & ";Extended Properties=""Excel 8.0;IMEX=2""")
+                        Con = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & filepath & ";Extended Properties=""Excel 8.0;IMEX=2""")
                     Else
-                        conStr = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & filepath & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=2""")
+                        Con = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & filepath & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=2""")
                     End If
 
-                    conStr.Open()
+                    Con.Open()
 
                     ' Sheet headers contain spaces, so they must stay bracketed. Every request
                     ' value is embedded as a literal with its quotes doubled, e.g. O'Neil becomes
                     ' 'O''Neil'. CrtdBy takes the user id and CrtdDt takes the request's
                     ' evDateTime text.
                     Dim str As String = "SELECT [Branch Name],[Account ID],[Outstanding],[Borrower Name],[Borrower Mobile No],[Present ROI],[Bank name and ROI],[Our Card Rate],[Remarks],[Retained],'" & Replace(filename, "'", "''") & "' As Filename ,'" & Replace(CycleId, "'", "''") & "' as Cycleid,'" & Replace(BSDT, "'", "''") & "' as BusnDt, '" & Replace(valuedt, "'", "''") & "' as Valuedt,'N' as Approve,'" & Replace(USRID, "'", "''") & "' as CrtdBy,'" & Replace(DTID, "'", "''") & "' as CrtdDt   FROM [Sheet1$]  where [Branch Name] Is Not Null OR[Account ID] Is Not Null OR[Outstanding] Is Not Null OR[Borrower Name] Is Not Null OR[Borrower Mobile No] Is Not Null OR[Present ROI] Is Not Null OR[Bank name and ROI] Is Not Null OR[Our Card Rate] Is Not Null OR[Remarks] Is Not Null OR[Retained] Is Not Null"
-                    cmd = New OleDbCommand(str, conStr)
+                    cmd = New OleDbCommand(str, Con)
                     Using dr As System.Data.Common.DbDataReader = cmd.ExecuteReader()
 
 
@@ -171,7 +171,7 @@ Namespace DAL_SysAdmin
             Catch
                 Throw
             Finally
-                conStr.Close()
+                Con.Close()
             End Try
 
         End Function

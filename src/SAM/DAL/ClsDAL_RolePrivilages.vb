@@ -96,7 +96,7 @@ Public Class ClsDAL_RolePrivilages
             Dim DSXML As New DataSet
             Dim dcTemp As DataColumnCollection
             Dim dr As DataRow
-            Dim intCol As Integer
+            Dim intRow As Integer
 
             Dim ds As New DataSet
 
@@ -143,10 +143,10 @@ Public Class ClsDAL_RolePrivilages
 
             ' If the input converts to a set with no tables, every flag stays "0".
             If ds.Tables.Count > 0 Then
-                For intCol = 0 To ds.Tables(0).Rows.Count - 1
+                For intRow = 0 To ds.Tables(0).Rows.Count - 1
                     ' Column 1 of each input row must hold one of the fifteen column names, or the
                     ' lookup throws; a name listed twice just sets "1" again.
-                    DSXML.Tables(0).Rows(0)(ds.Tables(0).Rows(intCol)(1)) = "1"
+                    DSXML.Tables(0).Rows(0)(ds.Tables(0).Rows(intRow)(1)) = "1"
                 Next
             End If
             Return DSXML.GetXml()

@@ -124,8 +124,8 @@ Public Class DAL_UserRoleChng
         ' With no resolver, external DTDs and entities are not fetched while loading.
         xmldoc.XmlResolver = Nothing
         xmldoc.LoadXml(XMLStr)
-        Dim xmluserdetails As XmlElement = xmldoc.GetElementsByTagName(TagName).Item(0)
-        xmluserdetails.InnerXml = value
+        Dim objXMLElement As XmlElement = xmldoc.GetElementsByTagName(TagName).Item(0)
+        objXMLElement.InnerXml = value
         Return xmldoc.InnerXml
     End Function
 

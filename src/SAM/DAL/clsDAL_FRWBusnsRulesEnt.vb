@@ -33,7 +33,7 @@ Public Class clsDAL_FRWBusnsRulesEnt
     Private objtxn As New DAComCon
     Private objUnA As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
     Dim objbr As New BRValidation.ClsBRValidation
-    Dim objtll As New StrManip
+    Dim objtdll As New StrManip
     Private Dss As DataSet
     Private P_strType As String
     Private _ScrXmlSchema As String

@@ -121,10 +121,10 @@ Public Class clsDAL_ScreenMaster
     ''' Entities stay escaped, e.g. "a&amp;amp;b".
     ''' </summary>
     Public Function GetTagValue(ByVal Str As String, ByVal TagName As String) As String
-        Dim DOMElement As New XmlDocument
-        DOMElement.LoadXml(Str)
+        Dim XMLDoc As New XmlDocument
+        XMLDoc.LoadXml(Str)
         Dim Nodelist As XmlNodeList
-        Nodelist = DOMElement.GetElementsByTagName(TagName)
+        Nodelist = XMLDoc.GetElementsByTagName(TagName)
         If Nodelist.Count > 0 Then
             Return Nodelist.Item(0).InnerXml
         Else
