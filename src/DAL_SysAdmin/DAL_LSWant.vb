@@ -53,7 +53,6 @@ Public Class DAL_LSWant
             P_strType = objBConfg.GetDBType
             objdb = New DataAccess
             objdb.propDBType = P_strType
-            Exit Try
         Catch ex As Exception
             Throw
         Finally

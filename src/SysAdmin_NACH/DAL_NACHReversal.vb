@@ -54,7 +54,6 @@ Public Class DAL_NACHReversal
             P_strType = objBConfg.GetDBType
             objdb = New DataAccess
             objdb.propDBType = P_strType
-            Exit Try
         Catch ex As Exception
             Throw
         Finally
