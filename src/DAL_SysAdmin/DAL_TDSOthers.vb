@@ -119,9 +119,9 @@ Namespace DAL_SysAdmin
                     End If
                     objConnection.Open()
 
-                    ' File name and business date are inlined as SQL literals, so each single quote is
-                    ' doubled to keep the literal closed. The sheet must be named Sheet1 and have
-                    ' the six bracketed header names. Every row gets Status 'N'.
+                    ' File name and business date are inlined as SQL literals, so each single
+                    ' quote is doubled to keep the literal closed. The sheet must be named Sheet1
+                    ' and have the six bracketed header names. Every row gets Status 'N'.
                     Dim myData As String = "SELECT '" + Replace(filename, "'", "''") + "' As FileName ,'" & Replace(strBusnsDt, "'", "''") & "' as BusnsDt,'" & Replace(strBusnsDt, "'", "''") & "' as  ValueDt,'N' as Status , [BranchName],[GLHeadId],[AccountNumber],[Debit],[Credit],[ChequeNo] from [Sheet1$]  where [BranchName] Is Not Null OR  [AccountNumber] Is Not Null OR [Debit] Is Not Null OR [GLHeadId] Is Not Null OR [Credit] Is Not Null"
                     Dim dbCommand As New OleDbCommand(myData, objConnection)
 
